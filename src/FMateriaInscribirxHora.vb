@@ -605,6 +605,9 @@ Public Class FMateriaInscribirxHora
             dr("clave_carrera") = CType(obj_gruposxmateria("clave_carrera_materia"), String)
             dr("empalma") = ""
             dr("clave_paquete") = "XX"
+            dr("vigencia_inicial") = obj_gruposxmateria("vigencia_inicial")
+            dr("vigencia_final") = obj_gruposxmateria("vigencia_final")
+            dr("modular") = obj_gruposxmateria("modular")
 
             DT_gridview.Rows.Add(dr)
         End If

@@ -1317,6 +1317,47 @@ ACTUALIZAR_ERRORES:
         Me.Close()
     End Sub
 
+    ''' <summary>
+    ''' The steps of FMateriaInscribirxHora.b_inscribir_Click: a marked group, a timetable clash
+    ''' check against the stored enrolment, the workshop rule, then the enrolment itself, which is
+    ''' skipped when the host only wants the chosen group back (noInsertarParaAutorizaciones). A
+    ''' refused write re-reads the capacities and closes nothing.
+    ''' </summary>
+    Private Sub InscribirMateria()
+        Dim indice As Short = -1, idIngles As Long = 0, msgerror As String = ""
+        If Not Busca_Renglones_DataGridView_Marcados(indice, idIngles) Then
+            MessageBox.Show("Favor de marcar el grupo a INSCRIBIR", "AVISO", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+            Exit Sub
+        End If
+
+        Dim verifica_empalme As New Verifica_Empalmes.CVerificaEmpalmes(My.Settings.escolarConnectionString)
+        Dim claves_gruposxmateria As String = verifica_empalme.Verifica_Empalme(hora_inicio_inscribir, hora_final_inscribir, dias_inscribir, clave_unica, cicloEscolarInscripcion.Ciclo, cicloEscolarInscripcion.Periodo, 1, plan, clave_carrera, generacion, vigencia_i, vigencia_f, modular)
+        If claves_gruposxmateria <> "" Then
+            MessageBox.Show("La Materia a Inscribir se empalma con: " & vbNewLine & vbNewLine & claves_gruposxmateria, "ERROR", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            Exit Sub
+        End If
+
+        Dim obj_valida_inscrip_taller As New Valida_Inscripcion_Taller.CValidaInscripcionTaller(My.Settings.escolarConnectionString)
+        If Not obj_valida_inscrip_taller.Valida_Inscripcion_Taller2(clave_materia, clave_carrera_materia_inscrita, rpe_profesor, cicloEscolarInscripcion.Ciclo, cicloEscolarInscripcion.Periodo, clave_unica, plan, obj_cupos, False, False, "", str_grado, int_nivel_materia, False, "NORMAL") Then
+            Exit Sub
+        End If
+
+        If Not noInsertarParaAutorizaciones Then
+            If Not OBJ_COMPARTIDA.Inserta_inscripcion_BD(clave_unica, clave_materia, clave_grupo, cicloEscolarInscripcion, clave_carrera, cupo, nivel_preinscrita, tipo_modalidad,
+                                                         sqlconexion, es_comun, str_usuario, plan, generacion, ForAll.LOGAPLICACION.PREINSCRIPCION,
+                                                         idLogTramite, ForAll.LOGPROCESO.INSCRIPCION, idTipoProceso,
+                                                         clave_carrera_materia_inscrita, clave_materia_revalidada, idTipoElectiva, clave_paquete, objIdioma = IDIOMA.INGLES, msgerror, False) Then
+                MessageBox.Show(msgerror, "ERROR", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                Volver_Generar_Capacidades(clave_materia, False, True)
+                Exit Sub
+            End If
+            MessageBox.Show("La materia fue inscrita correctamente", "AVISO", MessageBoxButtons.OK, MessageBoxIcon.Information)
+        End If
+        edo_materia = 1
+        bandera_inscribio = True
+        Me.Close()
+    End Sub
+
 #End Region
 
 #Region "transición de los botones"

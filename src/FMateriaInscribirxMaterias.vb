@@ -228,6 +228,61 @@ Partial Public Class FMateriaInscribirxMaterias
         Return False
 
     End Function
+
+    ''' <summary>
+    ''' Enrols one group of each subject, each one revalidating clave_materia. A group must be
+    ''' marked in each grid; neither may clash with the stored enrolment nor the two with each
+    ''' other; a workshop must pass CASO_Inscripcion_TallerxRPE_Diferente. A refused write shows
+    ''' its message and re-reads the capacities of that grid.
+    ''' </summary>
+    Private Sub b_inscribir_Click(ByVal sender As Object, ByVal e As EventArgs)
+        If Not Busca_Renglones_DataGridView_Marcados(dgv_confirmar) OrElse Not Busca_Renglones_DataGridView_Marcados(dgv_confirmar2) Then
+            MessageBoxx("Favor de marcar un grupo de cada materia a INSCRIBIR", "AVISO", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+            Exit Sub
+        End If
+
+        Dim verifica_empalme As New Verifica_Empalmes.CVerificaEmpalmes(My.Settings.escolarConnectionString)
+        Dim claves_gruposxmateria As String = verifica_empalme.Verifica_Empalme(hora_inicio_inscribir1, hora_final_inscribir1, dias_inscribir1, clave_unica, cicloEscolarInscribir.Ciclo, cicloEscolarInscribir.Periodo, 1, plan, clave_carrera, generacion, vigencia_i1, vigencia_f1, modular1) & _
+                                              verifica_empalme.Verifica_Empalme(hora_inicio_inscribir2, hora_final_inscribir2, dias_inscribir2, clave_unica, cicloEscolarInscribir.Ciclo, cicloEscolarInscribir.Periodo, 1, plan, clave_carrera, generacion, vigencia_i2, vigencia_f2, modular2)
+        ' The marked rows of the first grid are compared with those of the second by the same rule.
+        For Each renglon1 As DataGridViewRow In dgv_confirmar.Rows
+            For Each renglon2 As DataGridViewRow In dgv_confirmar2.Rows
+                If renglon1.Cells(0).Value = 1 AndAlso renglon2.Cells(0).Value = 1 AndAlso Existe_Dias(renglon1.Cells(7).Value, renglon2.Cells(7).Value) AndAlso _
+                   Not {HORA.ESTA_FUERA_HORAS, HORA.ESTA_ANTES_HORA_INICIAL, HORA.ESTA_DESPUES_HORA_FINAL}.Contains(Existe_Horario_Empalmado(CType(renglon1.DataBoundItem, DataRowView).Row, renglon2)) Then
+                    claves_gruposxmateria &= renglon1.Cells(4).Value & vbNewLine
+                End If
+            Next
+        Next
+        If claves_gruposxmateria <> "" Then
+            MessageBoxx("La Materia a Inscribir se empalma con: " & vbNewLine & vbNewLine & claves_gruposxmateria, "ERROR", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            Exit Sub
+        End If
+
+        If (Busca_Materia_Taller(clave_materia_revalidada1, DT_talleres1) AndAlso Not CASO_Inscripcion_TallerxRPE_Diferente(rpe_profesor1, DT_ultimo_taller_inscrito, clave_carrera)) OrElse _
+           (Busca_Materia_Taller(clave_materia_revalidada2, DT_talleres2) AndAlso Not CASO_Inscripcion_TallerxRPE_Diferente(rpe_profesor2, DT_ultimo_taller_inscrito, clave_carrera)) Then
+            Exit Sub
+        End If
+
+        Dim obj_compartida As New Compartida.ForAll
+        Dim proceso As Compartida.ForAll.PROCESO_CALENDARIO = obj_compartida.RetornaProcesoCalendarioActual(sqlconexion, Date.Today)
+        Dim t_log As Compartida.ForAll.LOGTRAMITE = obj_compartida.RetornaLogTramite(proceso)
+        Dim grupos = {New With {.clave = clave_materia_revalidada1, .grupo = clave_grupo1, .cupo = cupo1, .carrera = clave_carrera_materia_inscrita1, .dgv = dgv_confirmar}, _
+                      New With {.clave = clave_materia_revalidada2, .grupo = clave_grupo2, .cupo = cupo2, .carrera = clave_carrera_materia_inscrita2, .dgv = dgv_confirmar2}}
+        For Each grupo In grupos
+            Dim msgerror As String = ""
+            If Not obj_compartida.Inserta_inscripcion_BD(clave_unica, grupo.clave, grupo.grupo, cicloEscolarInscribir, clave_carrera, grupo.cupo, nivel_preinscrita, tipo_modalidad, _
+                                                         sqlconexion, es_comun, str_usuario, plan, generacion, Compartida.ForAll.LOGAPLICACION.PREINSCRIPCION, _
+                                                         t_log, Compartida.ForAll.LOGPROCESO.INSCRIPCION, proceso, grupo.carrera, clave_materia, idTipoElectiva, clave_paquete, False, msgerror, False) Then
+                MessageBoxx(msgerror, "ERROR", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                Validar_Cupos_Again(grupo.clave, grupo.dgv, ds_comunes)
+                Exit Sub
+            End If
+        Next
+        MessageBoxx("Las materias fueron inscritas correctamente", "AVISO", MessageBoxButtons.OK, MessageBoxIcon.Information)
+        edo_materia = 1
+        bandera_inscribio = True
+        Me.Close()
+    End Sub
 #End Region
 
 #Region "Funcion que oculta las columnas no deseadas"
@@ -869,7 +924,7 @@ Partial Public Class FMateriaInscribirxMaterias
         If Not e.ColumnIndex = -1 AndAlso e.ColumnIndex = 0 Then
             ' After CommitEdit, a checked cell holds 1. Checking marks the clicked group orange
             ' and unmarks the other editable groups. It then copies the row into the grid-1 fields
-            ' by cell position: 2 group, 5 rpe, 7 days, 9 and 10 times, 12 capacity, 14 career, 18
+            ' by cell position: 2 group, 5 rpe, 7 days, 9 and 10 times, 12 capacity, 14 career, 19
             ' package, 21 to 23 dates and modular. Adding a column shifts all of these.
             If dgrow.Cells(e.ColumnIndex).ReadOnly = False AndAlso dgrow.Cells(e.ColumnIndex).Value = 1 Then
                 For i As Short = 0 To 1
@@ -897,7 +952,7 @@ Partial Public Class FMateriaInscribirxMaterias
                 Me.clave_carrera_materia_inscrita1 = dgrow.Cells(14).Value
                 Me.rpe_profesor1 = dgrow.Cells(5).Value
                 ' clave_paquete is shared by both grids, so the last grid clicked sets it.
-                clave_paquete = dgrow.Cells(18).Value
+                clave_paquete = dgrow.Cells(19).Value
                 'Guardamos la informacion para la insercion en la BD de los tiempos de cada materia al momento de 
                 '       inscibirlas
                 vigencia_i1 = dgrow.Cells(21).Value
@@ -974,7 +1029,7 @@ Partial Public Class FMateriaInscribirxMaterias
                 End If
                 Me.clave_carrera_materia_inscrita2 = dgrow.Cells(14).Value
                 Me.rpe_profesor2 = dgrow.Cells(5).Value
-                clave_paquete = dgrow.Cells(18).Value
+                clave_paquete = dgrow.Cells(19).Value
 
             Else
 
