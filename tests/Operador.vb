@@ -1,0 +1,54 @@
+Imports System.Reflection
+
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+''' <summary>
+''' Acts as the user while the code under test blocks in ShowDialog or MessageBox.Show: on a
+''' WinForms timer it closes every message box (keeping its text) and runs the given steps, one a
+''' tick, on the open dialog; once the steps are done it closes the dialog.
+''' </summary>
+Public Class Operador
+    Implements IDisposable
+    Public ReadOnly Mensajes As New List(Of String)
+    Private ReadOnly pasos As New Queue(Of Action(Of Form))
+    Private WithEvents reloj As New Timer With {.Interval = 100}
+    Private ocupado As Boolean
+
+    Public Sub New(ByVal ParamArray pasos() As Action(Of Form))
+        For Each paso As Action(Of Form) In pasos
+            Me.pasos.Enqueue(paso)
+        Next
+        reloj.Start()
+    End Sub
+
+    Private Sub reloj_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles reloj.Tick
+        Dim abiertas As List(Of Form) = Application.OpenForms.Cast(Of Form).ToList()
+        Dim mensaje As Form = abiertas.FirstOrDefault(Function(f) f.GetType().Name = "MessageBoxForm")
+        If mensaje IsNot Nothing Then
+            Mensajes.Add(CStr(mensaje.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(mensaje)))
+            mensaje.Close()
+            Return
+        End If
+        Dim dialogo As Form = abiertas.FirstOrDefault(Function(f) f.GetType().Name.StartsWith("FMateria") AndAlso f.Visible)
+        If dialogo Is Nothing OrElse ocupado Then Return
+        ocupado = True
+        If pasos.Count > 0 Then pasos.Dequeue()(dialogo) Else dialogo.Close()
+        ocupado = False
+    End Sub
+
+    ''' <summary>
+    ''' Ticks the check box of a grid row as a click does: the value, then CellContentClick.
+    ''' </summary>
+    Public Shared Sub Marca(ByVal dgv As DataGridView, ByVal renglon As Integer)
+        dgv.Rows(renglon).Cells(0).Value = 1
+        GetType(DataGridView).GetMethod("OnCellContentClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(dgv, {New DataGridViewCellEventArgs(0, renglon)})
+    End Sub
+
+    Public Shared Function Control(Of T As Windows.Forms.Control)(ByVal dialogo As Form, ByVal nombre As String) As T
+        Return CType(dialogo.Controls.Find(nombre, True)(0), T)
+    End Function
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        reloj.Dispose()
+    End Sub
+End Class
