@@ -339,8 +339,8 @@ registra_error:
         renglon_saturado = 0 : renglon_empalmado = 0 : xDefault = 0
 
         ' Only rows whose ReadOnly flag is set are counted. ActualizarPropiedadesRenglon sets that
-        ' flag on every row it colours, free rows included. Rows it never touched are skipped and
-        ' keep xDefault below the row count.
+        ' flag on the rows it colours as full or clashing; free rows keep an editable checkbox
+        ' and are skipped, which keeps xDefault below the row count.
         For ronda_evitar_inscribir = 0 To Me.DGVConfirmar.Rows.Count - 1
             renglon_marcados = Me.DGVConfirmar.Rows.Item(ronda_evitar_inscribir).ReadOnly
 
@@ -837,15 +837,19 @@ ACTUALIZAR_ERRORES:
     End Sub
 
     ''' <summary>
-    ''' The row is always made read-only. seleccionable only controls whether checkbox column 0 can
-    ''' still be edited, and any existing tick is cleared.
+    ''' Every cell but checkbox column 0 is made read-only; seleccionable controls whether column
+    ''' 0 can still be edited, and any existing tick is cleared. A selectable row is not read-only
+    ''' as a row: .NET clears the row's flag when one of its cells is made editable, Mono does not,
+    ''' so the cells are set one by one.
     ''' </summary>
     Private Sub ActualizarPropiedadesRenglon(ByRef renglon As DataGridViewRow, ByVal color As Color, ByVal seleccionable As Boolean)
         renglon.DefaultCellStyle.BackColor = color
         renglon.Cells(0).Style.BackColor = color
         renglon.Selected = False
-        renglon.ReadOnly = True
-        renglon.Cells(0).ReadOnly = Not seleccionable
+        renglon.ReadOnly = Not seleccionable
+        For Each celda As DataGridViewCell In renglon.Cells
+            celda.ReadOnly = celda.ColumnIndex > 0 OrElse Not seleccionable
+        Next
         If renglon.Cells(0).Value = 1 Then
             renglon.Cells(0).Value = 0
         End If
@@ -953,6 +957,7 @@ ACTUALIZAR_ERRORES:
             .Item("clave_carrera") = claveCarrera
             .Item("empalma") = ""
             .Item("cupoxMateria") = 1000
+            .Item("Solicitudes") = 0
             .Item("clave_paquete") = ""
             .Item("vigencia_inicial") = OBJ_COMPARTIDA.CalcularVigenciasIngles(True, cicloEscolarInscripcion)
             .Item("vigencia_final") = OBJ_COMPARTIDA.CalcularVigenciasIngles(False, cicloEscolarInscripcion)

@@ -3,10 +3,13 @@
 ' or change stays in memory for as long as the server runs.
 
 Public Class Procedimientos
-    Private ReadOnly ds As New DataSet
+    ''' <summary>The tables of the data file, with what the writing procedures changed.</summary>
+    Public ReadOnly Tablas As New DataSet
+    ''' <summary>The local port the server listens on.</summary>
+    Public Puerto As Integer
 
     Public Sub New(ByVal archivo As String)
-        ds.ReadXml(archivo)
+        Tablas.ReadXml(archivo)
     End Sub
 
     ''' <summary>
@@ -14,7 +17,7 @@ Public Class Procedimientos
     ''' throws, and the client gets the message as a SqlException.
     ''' </summary>
     Public Function Ejecuta(ByVal nombre As String, ByVal p As Dictionary(Of String, Object)) As List(Of DataTable)
-        SyncLock ds
+        SyncLock Tablas
             Select Case nombre
                 Case "Consulta_GruposxCicloxPeriodoxCarreraxHoraxDia2"
                     Return {TablaGrupos(Grupos(p, "")), Talleres(""), UltimoTaller(p, ""), Cupos()}.ToList()
@@ -34,7 +37,7 @@ Public Class Procedimientos
                 Case "Actualiza_Inscripcion"
                     Return {ActualizaInscripcion(p)}.ToList()
                 Case "Inserta_ListaEspera"
-                    ds.Tables("lista_espera").Rows.Add(Nueva("lista_espera", "clave_unica", Texto(p, "@clave"), "clave_materia", Texto(p, "@materia"), "ciclo", Texto(p, "@ciclo"), _
+                    Tablas.Tables("lista_espera").Rows.Add(Nueva("lista_espera", "clave_unica", Texto(p, "@clave"), "clave_materia", Texto(p, "@materia"), "ciclo", Texto(p, "@ciclo"), _
                                                              "periodo", Texto(p, "@periodo"), "motivo", Texto(p, "@motivo"), "usuario", Texto(p, "@usuario")))
                     Return New List(Of DataTable)
                 Case "Ordena_Sobrecupo_AutorizacionAlumnos"
@@ -55,8 +58,8 @@ Public Class Procedimientos
 
 #Region "TABLAS"
     Private Function Renglones(ByVal tabla As String) As IEnumerable(Of DataRow)
-        If Not ds.Tables.Contains(tabla) Then Return New DataRow() {}
-        Return ds.Tables(tabla).Rows.Cast(Of DataRow)()
+        If Not Tablas.Tables.Contains(tabla) Then Return New DataRow() {}
+        Return Tablas.Tables(tabla).Rows.Cast(Of DataRow)()
     End Function
 
     Private Shared Function Campo(ByVal renglon As DataRow, ByVal columna As String) As String
@@ -102,7 +105,7 @@ Public Class Procedimientos
     ''' A new row of a data table from name/value pairs.
     ''' </summary>
     Private Function Nueva(ByVal tabla As String, ByVal ParamArray pares() As String) As DataRow
-        Dim renglon As DataRow = ds.Tables(tabla).NewRow()
+        Dim renglon As DataRow = Tablas.Tables(tabla).NewRow()
         For i As Integer = 0 To pares.Length - 1 Step 2
             renglon(pares(i)) = pares(i + 1)
         Next
@@ -236,7 +239,7 @@ Public Class Procedimientos
             Return Resultado(0, "La materia " & NombreMateria(materia) & " ya está inscrita")
         End If
         If Inscritos(materia, grupo, p) >= CInt(p("@cupo")) Then Return Resultado(0, "El grupo " & materia & "-" & grupo & " ya está SATURADO")
-        ds.Tables("inscripcion").Rows.Add(Nueva("inscripcion", "clave_unica", Texto(p, "@clave"), "clave_materia", materia, "clave_grupo", grupo, "ciclo", Texto(p, "@ciclo"), _
+        Tablas.Tables("inscripcion").Rows.Add(Nueva("inscripcion", "clave_unica", Texto(p, "@clave"), "clave_materia", materia, "clave_grupo", grupo, "ciclo", Texto(p, "@ciclo"), _
                                                  "periodo", Texto(p, "@periodo"), "edo", "1", "carrera", Texto(p, "@carrera"), "revalidada", Texto(p, "@revalidada"), _
                                                  "paquete", Texto(p, "@paquete"), "usuario", Texto(p, "@usuario")))
         Return Resultado(1, "")

@@ -14,16 +14,15 @@ Public Module Tds
     ''' </summary>
     Sub Main(ByVal args() As String)
         Dim datos As String = If(args.Length > 1, args(1), Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "escolar.xml"))
-        Dim escucha As TcpListener = Inicia(CInt(args(0)), datos)
-        Console.WriteLine("Escuchando en 127.0.0.1:" & CType(escucha.LocalEndpoint, IPEndPoint).Port)
+        Console.WriteLine("Escuchando en 127.0.0.1:" & Inicia(CInt(args(0)), datos).Puerto)
         Threading.Thread.Sleep(Threading.Timeout.Infinite)
     End Sub
 
     ''' <summary>
     ''' Loads the data file and serves connections on a background thread. Port 0 takes a free
-    ''' one; the listener's LocalEndpoint tells which.
+    ''' one; the answer's Puerto tells which.
     ''' </summary>
-    Public Function Inicia(ByVal puerto As Integer, ByVal datos As String) As TcpListener
+    Public Function Inicia(ByVal puerto As Integer, ByVal datos As String) As Procedimientos
         Dim base As New Procedimientos(datos)
         Dim escucha As New TcpListener(IPAddress.Loopback, puerto)
         escucha.Start()
@@ -37,7 +36,8 @@ Public Module Tds
                                          End Sub)
         hilo.IsBackground = True
         hilo.Start()
-        Return escucha
+        base.Puerto = CType(escucha.LocalEndpoint, IPEndPoint).Port
+        Return base
     End Function
 
     Private Sub Atiende(ByVal cliente As TcpClient, ByVal base As Procedimientos)

@@ -6,8 +6,16 @@ Public Module Base
     Public ReadOnly Ciclo As New Calcular_Ciclo_Periodo.CicloEscolar With {.Ciclo = "2026-2027", .Periodo = "01"}
     Public Const ALUMNO As String = "123456"
 
-    Public Function NuevaBase() As String
-        Dim escucha As Net.Sockets.TcpListener = EscolarStub.Tds.Inicia(0, IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "escolar.xml"))
-        Return "Data Source=127.0.0.1," & CType(escucha.LocalEndpoint, Net.IPEndPoint).Port & ";Initial Catalog=escolar;User ID=escolar;Password=escolar;Pooling=false"
+    Public Function NuevaBase(Optional ByRef base As EscolarStub.Procedimientos = Nothing) As String
+        base = EscolarStub.Tds.Inicia(0, IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "escolar.xml"))
+        Return "Data Source=127.0.0.1," & base.Puerto & ";Initial Catalog=escolar;User ID=escolar;Password=escolar;Pooling=false"
+    End Function
+
+    ''' <summary>
+    ''' "materia-grupo" of each of the student's enrolments, as the library reads them back.
+    ''' </summary>
+    Public Function Inscritas(ByVal cadena As String) As String()
+        Return New Compartida.ForAll().Consulta_InscripcionesxClaveUnica_BD(ALUMNO, Ciclo, False, "", 2013, "001", 2024, cadena).Rows.Cast(Of DataRow) _
+               .Select(Function(r) CStr(r("clave_materia")) & "-" & CStr(r("clave_grupo"))).Distinct().ToArray()
     End Function
 End Module

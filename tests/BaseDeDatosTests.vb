@@ -18,7 +18,7 @@ Public Class BaseDeDatosTests
 
     <Fact>
     Public Sub Inscribir_se_lee_despues_y_rechaza_repetida_y_grupo_lleno()
-        Assert.Equal({"1003", "1009"}, Inscripciones().Rows.Cast(Of DataRow).Select(Function(r) CStr(r("clave_materia"))).ToArray())
+        Assert.Equal({"1003-001", "1009-001"}, Inscritas(cadena))
         Dim mensaje As String = ""
         Assert.True(Inscribe(ALUMNO, "1001", "003", 30, mensaje))
         Dim nuevas As DataRow() = Inscripciones().Select("clave_materia = '1001'")

@@ -4,8 +4,8 @@ Imports System.Reflection
 
 ''' <summary>
 ''' Acts as the user while the code under test blocks in ShowDialog or MessageBox.Show: on a
-''' WinForms timer it closes every message box (keeping its text) and runs the given steps, one a
-''' tick, on the open dialog; once the steps are done it closes the dialog.
+''' WinForms timer it closes every message box (keeping its text) and runs the given steps, one at
+''' a time, on the open dialog; once the steps are done it closes the dialog.
 ''' </summary>
 Public Class Operador
     Implements IDisposable
@@ -31,9 +31,14 @@ Public Class Operador
         End If
         Dim dialogo As Form = abiertas.FirstOrDefault(Function(f) f.GetType().Name.StartsWith("FMateria") AndAlso f.Visible)
         If dialogo Is Nothing OrElse ocupado Then Return
+        ' The step runs outside this handler: the timer does not tick again until its handler
+        ' returns, and a step may open a message box.
         ocupado = True
-        If pasos.Count > 0 Then pasos.Dequeue()(dialogo) Else dialogo.Close()
-        ocupado = False
+        Dim paso As Action(Of Form) = If(pasos.Count > 0, pasos.Dequeue(), Sub(d) d.Close())
+        dialogo.BeginInvoke(Sub()
+                                paso(dialogo)
+                                ocupado = False
+                            End Sub)
     End Sub
 
     ''' <summary>
