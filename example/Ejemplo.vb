@@ -18,7 +18,7 @@ Public Module Ejemplo
 
     Private Function Materias() As ArrayList
         Materias = New ArrayList
-        For Each materia As String() In {({"1001", "CALCULO I"}), ({"1002", "FISICA I"}), ({"1003", "QUIMICA"}), ({"1005", "PROGRAMACION"}), ({"1010", "OPTATIVA I"}), ({"1020", "INGLES I"})}
+        For Each materia As String() In {({"1001", "CALCULO I"}), ({"1002", "FISICA I"}), ({"1003", "QUIMICA"}), ({"1004", "TALLER DE COMPUTO"}), ({"1005", "PROGRAMACION"}), ({"1006", "ESTADISTICA"}), ({"1008", "DIBUJO"}), ({"1010", "OPTATIVA I"}), ({"1020", "INGLES I"})}
             Materias.Add(New ForAll.MATERIA With {.ClaveMateria = materia(0), .Nombre = materia(1)})
         Next
     End Function
@@ -31,7 +31,7 @@ Public Module Ejemplo
         Select Case args(0)
             Case "hora"
                 Dim preinscritas As New ArrayList
-                For Each clave As String In {"1001", "1002", "1003", "1005"}
+                For Each clave As String In {"1001", "1002", "1003", "1004", "1005", "1006", "1008"}
                     preinscritas.Add(New ForAll.MAT_PRE_INSCRITAA With {.ClaveMateria = clave, .ClaveMateriaPlan = clave, .Autorizada = 1, .Nivel = 1})
                 Next
                 Dim solicitadas As New ArrayList From {New ForAll.MAT_SOLICITA_ALTA With {.ClaveMateria = "1005"}}

@@ -62,7 +62,7 @@ Module MCompartido
             .Name = nombre
             .AutoSizeMode = DataGridViewAutoSizeColumnMode.DisplayedCells
             .FlatStyle = FlatStyle.Standard
-            .CellTemplate = New DataGridViewCheckBoxCell()
+            .CellTemplate = New CeldaMarcado()
             .CellTemplate.Style.BackColor = color_desmarcado
             .ThreeState = False
             ' A checked cell holds 1, not True, so readers of this column must compare against 1
@@ -258,6 +258,21 @@ Module MCompartido
 #End Region
 
 End Module
+
+''' <summary>
+''' The checkbox cell of the Marcado column. Under Mono a cloned cell shares the template's style
+''' object, so colouring one row's checkbox would colour them all; each clone gets a copy of its
+''' own, as it does under .NET.
+''' </summary>
+Friend Class CeldaMarcado
+    Inherits DataGridViewCheckBoxCell
+
+    Public Overrides Function Clone() As Object
+        Dim celda As DataGridViewCell = CType(MyBase.Clone(), DataGridViewCell)
+        celda.Style = New DataGridViewCellStyle(Style)
+        Return celda
+    End Function
+End Class
 
 #Region " MESSAGE BOX FORMS "
 

@@ -48,6 +48,30 @@ Public Class DialogosTests
     End Sub
 
     <Fact>
+    Public Sub Por_hora_una_solicitud_pendiente_se_actualiza()
+        Using operador As New Operador(Marca("1005-001"), Pulsa("b_inscribir"))
+            Assert.Equal("inscribio=True grupos=1005-001 inscritas=", Ejemplo.AbreDialogo({"hora", "1", "7"}, cadena))
+        End Using
+        Assert.Contains("1005-001", Inscritas(cadena))
+    End Sub
+
+    <Fact>
+    Public Sub Por_hora_pide_autorizacion_a_la_tercera_vez_y_aplica_la_regla_del_taller()
+        Using operador As New Operador(Marca("1008-001"), Pulsa("b_inscribir"))
+            Assert.StartsWith("inscribio=False", Ejemplo.AbreDialogo({"hora", "6", "9"}, cadena))
+            Assert.Contains("por 3RA. VEZ", operador.Mensajes.Single())
+        End Using
+        Using operador As New Operador(Marca("1006-001"), Pulsa("b_inscribir"))
+            Assert.StartsWith("inscribio=True grupos=1006-001", Ejemplo.AbreDialogo({"hora", "6", "7"}, cadena))
+        End Using
+        Using operador As New Operador(Marca("1004-001"), Pulsa("b_inscribir"))
+            Assert.StartsWith("inscribio=False", Ejemplo.AbreDialogo({"hora", "3", "11"}, cadena))
+            Assert.Contains("OSCAR LUNA", operador.Mensajes.Single())
+        End Using
+        Assert.Equal({"1003-001", "1009-001", "1006-001"}, Inscritas(cadena))
+    End Sub
+
+    <Fact>
     Public Sub Por_materia_inscribe_el_grupo_marcado()
         Using operador As New Operador(Marca("1001-003"), Pulsa("b_inscribir"))
             Assert.Equal("inscribio=True grupo=003 edo=1", Ejemplo.AbreDialogo({"materia", "1001"}, cadena))
