@@ -260,9 +260,11 @@ Module MCompartido
 End Module
 
 ''' <summary>
-''' The checkbox cell of the Marcado column. Under Mono a cloned cell shares the template's style
-''' object, so colouring one row's checkbox would colour them all; each clone gets a copy of its
-''' own, as it does under .NET.
+''' The checkbox cell of the Marcado column, made to behave under Mono as it does under .NET: a
+''' clone gets a style of its own (Mono shares the template's, so colouring one row's checkbox
+''' coloured them all), and a click switches the value between FalseValue and TrueValue before
+''' CellContentClick is raised (Mono only flips the box on screen and commits the click later, so
+''' the forms read the old value, and commits True or False instead of TrueValue or FalseValue).
 ''' </summary>
 Friend Class CeldaMarcado
     Inherits DataGridViewCheckBoxCell
@@ -271,6 +273,20 @@ Friend Class CeldaMarcado
         Dim celda As DataGridViewCell = CType(MyBase.Clone(), DataGridViewCell)
         celda.Style = New DataGridViewCellStyle(Style)
         Return celda
+    End Function
+
+    Protected Overrides Sub OnContentClick(ByVal e As DataGridViewCellEventArgs)
+        If Not Me.ReadOnly Then Value = If(Equals(Value, TrueValue), FalseValue, TrueValue)
+    End Sub
+
+    ' When the current cell moves on, Mono commits the box's on-screen state; these two make that
+    ' commit hand back the value the cell already holds.
+    Public Overrides Function GetEditingCellFormattedValue(ByVal context As DataGridViewDataErrorContexts) As Object
+        Return Equals(Value, TrueValue)
+    End Function
+
+    Public Overrides Function ParseFormattedValue(ByVal formattedValue As Object, ByVal cellStyle As DataGridViewCellStyle, ByVal formattedValueTypeConverter As System.ComponentModel.TypeConverter, ByVal valueTypeConverter As System.ComponentModel.TypeConverter) As Object
+        Return If(CBool(formattedValue), TrueValue, FalseValue)
     End Function
 End Class
 

@@ -42,10 +42,10 @@ Public Class Operador
     End Sub
 
     ''' <summary>
-    ''' Ticks the check box of a grid row as a click does: the value, then CellContentClick.
+    ''' Clicks the check box of a grid row: the cell switches its value, then the grid raises
+    ''' CellContentClick.
     ''' </summary>
     Public Shared Sub Marca(ByVal dgv As DataGridView, ByVal renglon As Integer)
-        dgv.Rows(renglon).Cells(0).Value = 1
         GetType(DataGridView).GetMethod("OnCellContentClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(dgv, {New DataGridViewCellEventArgs(0, renglon)})
     End Sub
 
