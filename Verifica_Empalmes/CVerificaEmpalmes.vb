@@ -31,7 +31,7 @@ Public Class CVerificaEmpalmes
                 If Not CStr(inscrita("dias")).Intersect(dias).Any() Then Continue For
                 If CDbl(hora_final) <= CDbl(inscrita("hora_inicio")) OrElse CDbl(hora_inicio) >= CDbl(inscrita("hora_final")) Then Continue For
                 If modular AndAlso CBool(inscrita("modular")) AndAlso _
-                   (CDate(inscrita("vigencia_inicial")) >= CDate(vigencia_f) OrElse CDate(inscrita("vigencia_final")) <= CDate(vigencia_i)) Then Continue For
+                   (CDate(inscrita("vigencia_inicial")) > CDate(vigencia_f) OrElse CDate(inscrita("vigencia_final")) < CDate(vigencia_i)) Then Continue For
                 empalmes &= inscrita("nombre_materia") & vbNewLine
             Next
         Catch ex As Exception

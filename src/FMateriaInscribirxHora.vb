@@ -212,9 +212,9 @@ Public Class FMateriaInscribirxHora
             End If
         End If
 
-        ' Closes when the groups query failed, or when either the group table or the workshop
-        ' table is empty. A slot with groups but no workshop rows also ends here.
-        If hubo_error OrElse DT_gruposxdiaxhora Is Nothing OrElse DT_gruposxdiaxhora.Rows.Count = 0 OrElse DT_talleres Is Nothing OrElse DT_talleres.Rows.Count = 0 Then
+        ' Closes when the groups query failed or the group table is empty. An empty workshop
+        ' table only means that no group is a workshop.
+        If hubo_error OrElse DT_gruposxdiaxhora Is Nothing OrElse DT_gruposxdiaxhora.Rows.Count = 0 Then
             MessageBoxx("No existen grupos", "ERROR", MessageBoxButtons.OK, MessageBoxIcon.Error)
             Me.Close()
             Exit Sub
@@ -344,7 +344,7 @@ Public Class FMateriaInscribirxHora
             Exit Sub
         End If
 
-        If e.ColumnIndex <> -1 AndAlso e.ColumnIndex = 0 Then
+        If e.RowIndex <> -1 AndAlso e.ColumnIndex = 0 Then
             Dim hubo_error As Boolean
 
             If Not dgv_confirmar.Rows(e.RowIndex).Cells(e.ColumnIndex).ReadOnly AndAlso dgv_confirmar.Rows(e.RowIndex).Cells(e.ColumnIndex).Value = 1 Then
@@ -811,6 +811,8 @@ Public Class FMateriaInscribirxHora
                     Dim obj_valida_inscrip_taller As New Valida_Inscripcion_Taller.CValidaInscripcionTaller(My.Settings.escolarConnectionString)
 
                     ' When the workshop rule fails, nothing is shown here and the form stays open.
+                    ' obj_cupos is looked up again for the marked subject, as loading did for its row.
+                    If str_facultad = "015" Then Busca_Materia_Taller(clave_materia)
                     If obj_valida_inscrip_taller.Valida_Inscripcion_Taller2(clave_materia, clave_carrera_materia_inscrita, rpe_profesor, cicloEscolar.Ciclo, cicloEscolar.Periodo, clave_unica, plan, obj_cupos, False, False, "", str_grado, int_nivel_materia, False, "NORMAL") Then 'Me crearon este metodo para que valide con cupos de taller
 
                         ' A subject already in the requests list has its existing enrollment
@@ -1098,11 +1100,12 @@ Public Class FMateriaInscribirxHora
 
     ''' <summary>
     ''' list_mat_preinscritas must not be Nothing. That holds whenever a grid row exists, since rows
-    ''' are built only from that list. Returns 0 when nothing matches.
+    ''' are built only from that list. An entry matches by its plan key, or by its own key when the
+    ''' subject is in the revalidation list. Returns 0 when nothing matches.
     ''' </summary>
     Private Function Regresa_TipoModalidad_PreInscrita(ByVal clave_materia As String) As ForAll.TIPO_MODALIDAD_PRE
         For index As Integer = 0 To list_mat_preinscritas.Count - 1
-            If CType(list_mat_preinscritas(index), ForAll.MAT_PRE_INSCRITAA).ClaveMateriaPlan = clave_materia OrElse OBJ_COMPARTIDA.Existe_Materia_lmaterias_revalidadas(clave_materia, list_mat_revalidadas_encontradas, 0) Then
+            If CType(list_mat_preinscritas(index), ForAll.MAT_PRE_INSCRITAA).ClaveMateriaPlan = clave_materia OrElse (CType(list_mat_preinscritas(index), ForAll.MAT_PRE_INSCRITAA).ClaveMateria = clave_materia AndAlso OBJ_COMPARTIDA.Existe_Materia_lmaterias_revalidadas(clave_materia, list_mat_revalidadas_encontradas, 0)) Then
                 Return CType(list_mat_preinscritas(index), ForAll.MAT_PRE_INSCRITAA).ModalidadPreinscripcion
             End If
         Next
@@ -1403,8 +1406,8 @@ Public Class FMateriaInscribirxHora
     End Function
 
     ''' <summary>
-    ''' On a match, this sets obj_cupos from the workshop's nivel. The field keeps the value from
-    ''' the last match during loading, and b_inscribir passes that value to the workshop validator.
+    ''' On a match, this sets obj_cupos from the workshop's nivel. Loading calls it for each row, and
+    ''' b_inscribir again for the marked subject before it passes obj_cupos to the workshop validator.
     ''' </summary>
     Private Function Busca_Materia_Taller(ByVal clave_materia As String) As Boolean
         Try

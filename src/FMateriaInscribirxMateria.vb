@@ -412,12 +412,11 @@ ACTUALIZAR_ERRORES:
 
     Private Sub dgv_confirmar_CellContentClick(ByVal sender As System.Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles DGVConfirmar.CellContentClick
 
-        Dim colorRenglon As Color = CType(sender, DataGridView).Rows(e.RowIndex).DefaultCellStyle.BackColor
-        Dim solicitudes As Short = CType(sender, DataGridView).Rows(e.RowIndex).Cells(17).Value.ToString
-
         If Me.bandera_iniciar_validaciones = True Then
             If e.ColumnIndex = 0 Then
                 If e.RowIndex <> -1 AndAlso Not CType(sender, DataGridView).Rows(e.RowIndex).ReadOnly AndAlso Not DGVConfirmar.Rows(e.RowIndex).Cells(e.ColumnIndex).ReadOnly Then
+                    Dim colorRenglon As Color = CType(sender, DataGridView).Rows(e.RowIndex).DefaultCellStyle.BackColor
+                    Dim solicitudes As Short = CType(sender, DataGridView).Rows(e.RowIndex).Cells(17).Value.ToString
                     ' A saturated row cannot be checked: its box is reset and a notice explains
                     ' why.
                     If EsSeleccionSaturada(colorRenglon, solicitudes) Then

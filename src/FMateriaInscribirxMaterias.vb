@@ -566,7 +566,7 @@ Partial Public Class FMateriaInscribirxMaterias
                 'PARA PONER EL CHECK
                 If dgv(0, i).Style.BackColor = color_saturado AndAlso _
             dgv(0, i).Style.BackColor <> color_marcado AndAlso dgv(0, i).ReadOnly = False Then dgv(0, i).ReadOnly = False
-                For j As Short = 1 To dgv.Rows.Count - 1
+                For j As Short = 1 To dgv.Columns.Count - 1
                     If dgv(j, i).Style.BackColor = color_saturado AndAlso _
                   dgv(j, i).Style.BackColor <> color_marcado AndAlso dgv(j, i).ReadOnly = False Then CType(dgv(j, i), DataGridViewTextBoxCell).ReadOnly = False
                 Next
@@ -888,7 +888,7 @@ Partial Public Class FMateriaInscribirxMaterias
         '##############################################################
         'Buscar si existen grupos LLENOS LLENOS&INSCRITOS=CAPACIDAD 
         '##############################################################
-        If Actualiza_Grupos_Saturados(Me.clave_materia, es_comun, ds_comunes, plan, clave_carrera, generacion, dgv) = False Then
+        If Actualiza_Grupos_Saturados(clave_materia, es_comun, ds_comunes, plan, clave_carrera, generacion, dgv) = False Then
             Me.MessageBoxx("Ocurrio un error al buscar las inscripciones", "ERROR", MessageBoxButtons.OK, MessageBoxIcon.Error)
             Return False
         Else
@@ -920,8 +920,8 @@ Partial Public Class FMateriaInscribirxMaterias
     Private Sub dgv_confirmar_CellContentClick(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles dgv_confirmar.CellContentClick
         ' Ignores clicks until a grid has finished loading.
         If Not bandera_iniciar_validaciones Then Exit Sub
-        Dim dgrow As DataGridViewRow = CType(sender, DataGridView).Rows(e.RowIndex)
-        If Not e.ColumnIndex = -1 AndAlso e.ColumnIndex = 0 Then
+        Dim dgrow As DataGridViewRow = If(e.RowIndex = -1, Nothing, CType(sender, DataGridView).Rows(e.RowIndex))
+        If Not e.RowIndex = -1 AndAlso e.ColumnIndex = 0 Then
             ' After CommitEdit, a checked cell holds 1. Checking marks the clicked group orange
             ' and unmarks the other editable groups. It then copies the row into the grid-1 fields
             ' by cell position: 2 group, 5 rpe, 7 days, 9 and 10 times, 12 capacity, 14 career, 19
@@ -997,8 +997,8 @@ Partial Public Class FMateriaInscribirxMaterias
     ''' </summary>
     Private Sub dgv_confirmar2_CellContentClick(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles dgv_confirmar2.CellContentClick
         If Not bandera_iniciar_validaciones Then Exit Sub
-        Dim dgrow As DataGridViewRow = CType(sender, DataGridView).Rows(e.RowIndex)
-        If Not e.ColumnIndex = -1 AndAlso e.ColumnIndex = 0 Then
+        Dim dgrow As DataGridViewRow = If(e.RowIndex = -1, Nothing, CType(sender, DataGridView).Rows(e.RowIndex))
+        If Not e.RowIndex = -1 AndAlso e.ColumnIndex = 0 Then
             If dgrow.Cells(e.ColumnIndex).ReadOnly = False AndAlso dgrow.Cells(e.ColumnIndex).Value = 1 Then
                 For i As Short = 0 To 1
                     'PASARLO AL RENGLON COMPLETO
@@ -1231,9 +1231,8 @@ Partial Public Class FMateriaInscribirxMaterias
 
     ''' <summary>
     ''' Returns the first index other than indice whose entry has CLaveRevalidada equal to
-    ''' clave_materia. The scan always starts from 0. With no such entry it returns indice
-    ''' unchanged, so a call with -1 yields -1 when nothing matches. Example: with matches at 2 and
-    ''' 5, indice -1 gives 2, indice 2 gives 5, and indice 5 gives 2 again.
+    ''' clave_materia. The scan always starts from 0. With no such entry it returns -1. Example:
+    ''' with matches at 2 and 5, indice -1 gives 2, indice 2 gives 5, and indice 5 gives 2 again.
     ''' </summary>
     Private Function Regresa_Indice_Valido(ByVal list_mat_revalidadas_encontrada_electiva As ArrayList, ByVal clave_materia As String, ByVal indice As Short) As Short
         For j As Short = 0 To list_mat_revalidadas_encontrada_electiva.Count - 1
@@ -1244,7 +1243,7 @@ Partial Public Class FMateriaInscribirxMaterias
                 End If
             End If
         Next
-        Return indice
+        Return -1
     End Function
 
 #End Region

@@ -250,7 +250,7 @@ Module MCompartido
         If If(modular1 = False, False, modular2) Then
             ' 10-Feb-2009  15-Jun-2009
             ' 16-Jun-2009  24-Jun-2009
-            If vigencia_inicial1 >= vigencia_final2 OrElse vigencia_final1 <= vigencia_inicial2 Then Return True
+            If vigencia_inicial1 > vigencia_final2 OrElse vigencia_final1 < vigencia_inicial2 Then Return True
         End If
         Return False
     End Function

@@ -241,7 +241,7 @@ Public Class Procedimientos
         If Inscritos(materia, grupo, p) >= CInt(p("@cupo")) Then Return Resultado(0, "El grupo " & materia & "-" & grupo & " ya está SATURADO")
         Tablas.Tables("inscripcion").Rows.Add(Nueva("inscripcion", "clave_unica", Texto(p, "@clave"), "clave_materia", materia, "clave_grupo", grupo, "ciclo", Texto(p, "@ciclo"), _
                                                  "periodo", Texto(p, "@periodo"), "edo", "1", "carrera", Texto(p, "@carrera"), "revalidada", Texto(p, "@revalidada"), _
-                                                 "paquete", Texto(p, "@paquete"), "usuario", Texto(p, "@usuario")))
+                                                 "paquete", Texto(p, "@paquete"), "usuario", Texto(p, "@usuario"), "modalidad", Texto(p, "@modalidad")))
         Return Resultado(1, "")
     End Function
 

@@ -23,6 +23,10 @@ Public Class DialogosTests
                End Sub
     End Function
 
+    Private Shared Function Encabezado(Optional ByVal grid As String = "") As Action(Of Form)
+        Return Sub(d) Operador.Encabezado(If(grid = "", DialogosTests.Grid(d), Operador.Control(Of DataGridView)(d, grid)))
+    End Function
+
     Private Shared Function Pulsa(ByVal boton As String) As Action(Of Form)
         Return Sub(d) Operador.Control(Of Button)(d, boton).PerformClick()
     End Function
@@ -31,7 +35,7 @@ Public Class DialogosTests
     Public Sub Por_hora_lista_con_colores_pide_marcar_e_inscribe()
         Dim colores As New Dictionary(Of String, Color)
         Using operador As New Operador(Sub(d) colores = Grid(d).Rows.Cast(Of DataGridViewRow).ToDictionary(Function(r) CStr(r.Cells("cve_gpo").Value), Function(r) r.DefaultCellStyle.BackColor),
-                                       Pulsa("b_inscribir"), Marca("1001-002"), Pulsa("b_inscribir"))
+                                       Encabezado(), Pulsa("b_inscribir"), Marca("1001-002"), Pulsa("b_inscribir"))
             Dim resultado As String = Ejemplo.AbreDialogo({"hora", "1", "7"}, cadena)
             Assert.Equal("inscribio=True grupos=1001-002 inscritas=1001-002:1", resultado)
             Assert.Equal({"Favor de marcar el grupo a INSCRIBIR", "La materia fue inscrita correctamente"}, operador.Mensajes)
@@ -41,6 +45,9 @@ Public Class DialogosTests
         Assert.Equal(Color.MediumSpringGreen, colores("1003-002"))
         Assert.Equal(Color.Empty, colores("1001-002"))
         Assert.Contains("1001-002", Inscritas(cadena))
+        ' Without any workshop in the data the slot still lists its groups.
+        base.Tablas.Tables("taller").Clear()
+        colores.Clear()
         Using operador As New Operador(Sub(d) colores = Grid(d).Rows.Cast(Of DataGridViewRow).ToDictionary(Function(r) CStr(r.Cells("cve_gpo").Value), Function(r) r.DefaultCellStyle.BackColor))
             Ejemplo.AbreDialogo({"hora", "1", "7"}, cadena)
         End Using
@@ -71,10 +78,40 @@ Public Class DialogosTests
         Assert.Equal({"1003-001", "1009-001", "1006-001"}, Inscritas(cadena))
     End Sub
 
+    ''' <summary>
+    ''' Opens the day/hour dialog as the host does, with the given lists, and returns what it hands back.
+    ''' </summary>
+    Private Function PorHora(ByVal preinscritas As ArrayList, ByVal revalidadas As ArrayList, ByVal dia As Integer, ByVal hora As Integer) As Boolean
+        Dim dialogo As New FMateriaInscribirxHora(ALUMNO, New SqlConnection(cadena), Ciclo, "001", preinscritas, New Point(hora, dia), New ForAll, hora & ":00", "DIA " & dia, ForAll.TIPOS_PROCESOS.INSCRIPCION, New ArrayList, "", revalidadas, "REGULAR", 2013, 0,
+                                                  FMateriaInscribirxHora.PROCESO_FINAL_REALIZAR.I_INSCRIPCION, New ArrayList, New ArrayList, 2013, cadena, ForAll.MODALIDAD.NORMAL, "015", "escolar", "", 1, 2024)
+        Return dialogo.Muestra_Dialogo_Inscribir(Nothing, Nothing, New ArrayList, Cursors.Default, New ArrayList)
+    End Function
+
+    Private Shared Function Preinscrita(ByVal clave As String, ByVal clave_plan As String, Optional ByVal modalidad As ForAll.TIPO_MODALIDAD_PRE = 0) As ForAll.MAT_PRE_INSCRITAA
+        Return New ForAll.MAT_PRE_INSCRITAA With {.ClaveMateria = clave, .ClaveMateriaPlan = clave_plan, .Autorizada = 1, .ModalidadPreinscripcion = modalidad}
+    End Function
+
+    <Fact>
+    Public Sub Por_hora_usa_la_modalidad_y_el_cupo_de_la_materia_marcada()
+        ' ETICA (1011) is taken for OPTATIVA I (1010) as an elective; the first entry has another modality.
+        Using operador As New Operador(Marca("1011-001"), Pulsa("b_inscribir"))
+            Assert.True(PorHora(New ArrayList From {Preinscrita("1001", "1001", ForAll.TIPO_MODALIDAD_PRE.AUTORIZA_PROFE), Preinscrita("1011", "1010", ForAll.TIPO_MODALIDAD_PRE.MATERIA_ELECTIVA_OPTATIVA)},
+                                New ArrayList From {New ForAll.MAT_REV_USADAA("1011", "1010", 0, 0, False)}, 5, 15))
+        End Using
+        Assert.Single(base.Tablas.Tables("inscripcion").Select("clave_materia = '1011' AND modalidad = '5'"))
+        ' TALLER DE ELECTRONICA (1007-001, one enrolled) counts its whole capacity; TALLER DE
+        ' COMPUTO (1004-002), listed after it at the same hour, counts the intermediate one.
+        Using operador As New Operador(Marca("1007-001"), Pulsa("b_inscribir"))
+            Assert.True(PorHora(New ArrayList From {Preinscrita("1007", "1007"), Preinscrita("1004", "1004")}, New ArrayList, 3, 13))
+            Assert.Equal({"La materia fue inscrita correctamente"}, operador.Mensajes)
+        End Using
+    End Sub
+
     <Fact>
     Public Sub Por_materia_inscribe_el_grupo_marcado()
-        Using operador As New Operador(Marca("1001-003"), Pulsa("b_inscribir"))
+        Using operador As New Operador(Encabezado(), Marca("1001-003"), Pulsa("b_inscribir"))
             Assert.Equal("inscribio=True grupo=003 edo=1", Ejemplo.AbreDialogo({"materia", "1001"}, cadena))
+            Assert.Equal({"La materia fue inscrita correctamente"}, operador.Mensajes)
         End Using
         Assert.Contains("1001-003", Inscritas(cadena))
     End Sub
@@ -123,11 +160,34 @@ Public Class DialogosTests
 
     <Fact>
     Public Sub Revalidada_por_dos_inscribe_ambas_y_rechaza_empalme_entre_ellas()
-        Using operador As New Operador(Marca("1011-001", "dgv_confirmar"), Marca("1012-002", "dgv_confirmar2"), Pulsa("b_inscribir"),
+        Using operador As New Operador(Encabezado("dgv_confirmar"), Encabezado("dgv_confirmar2"), Marca("1011-001", "dgv_confirmar"), Marca("1012-002", "dgv_confirmar2"), Pulsa("b_inscribir"),
                                        Marca("1012-001", "dgv_confirmar2"), Pulsa("b_inscribir"))
             Assert.Equal("inscribio=True grupos=001,001 edo=1", Ejemplo.AbreDialogo({"materias"}, cadena))
             Assert.StartsWith("La Materia a Inscribir se empalma con:", operador.Mensajes(0))
         End Using
         Assert.Equal({"1003-001", "1009-001", "1011-001", "1012-001"}, Inscritas(cadena))
+    End Sub
+
+    <Fact>
+    Public Sub Revalidada_por_dos_relee_el_grupo_que_se_lleno_y_pide_dos_materias()
+        ' ETICA 1011-001 keeps one place, which another student takes before Inscribir.
+        base.Tablas.Tables("grupo").Select("clave_materia = '1011'")(0)("capacidad") = "1"
+        Dim color_despues As Color
+        Using operador As New Operador(Marca("1011-001", "dgv_confirmar"), Marca("1012-001", "dgv_confirmar2"),
+                                       Sub(d) Call New ForAll().Inserta_inscripcion_BD("200009", "1011", "001", Ciclo, "001", 1, 0, 0, New SqlConnection(cadena), False, "otro", 2013, 2024, 0, 0, 0, 0, "001", "", 0, "", False, "", False),
+                                       Pulsa("b_inscribir"),
+                                       Sub(d) color_despues = Operador.Control(Of DataGridView)(d, "dgv_confirmar").Rows(0).DefaultCellStyle.BackColor)
+            Assert.StartsWith("inscribio=False", Ejemplo.AbreDialogo({"materias"}, cadena))
+            Assert.Contains("SATURADO", operador.Mensajes(0))
+        End Using
+        Assert.Equal(Color.LightGray, color_despues)
+
+        ' Only one subject revalidates OPTATIVA I here.
+        Dim dialogo As New FMateriaInscribirxMaterias(ALUMNO, New Collection From {"1010"}, New SqlConnection(cadena), Ciclo, "001", ForAll.TIPO_MODALIDAD_PRE.MATERIA_ELECTIVA_OPTATIVA, "OPTATIVA I", 0, 1, ForAll.EDO_INSCRIPCION.INSCRITA, "",
+                                                      "REGULAR", 2013, cadena, "escolar", "", 1, 2024, New ArrayList From {New ForAll.MAT_REV_USADAA("1011", "1010", 0, 0, False)}, 0)
+        Using operador As New Operador()
+            Assert.False(dialogo.Muestra_Dialogo_Inscribir(Nothing, Cursors.Default, Nothing, "", ""))
+            Assert.Equal({"Ocurrió un error al cargar las materias"}, operador.Mensajes)
+        End Using
     End Sub
 End Class

@@ -35,8 +35,14 @@ Public Class Operador
         ' returns, and a step may open a message box.
         ocupado = True
         Dim paso As Action(Of Form) = If(pasos.Count > 0, pasos.Dequeue(), Sub(d) d.Close())
+        ' A step that throws is reported among the messages, so that the test fails instead of
+        ' hanging.
         dialogo.BeginInvoke(Sub()
-                                paso(dialogo)
+                                Try
+                                    paso(dialogo)
+                                Catch ex As Exception
+                                    Mensajes.Add(ex.ToString())
+                                End Try
                                 ocupado = False
                             End Sub)
     End Sub
@@ -47,6 +53,16 @@ Public Class Operador
     ''' </summary>
     Public Shared Sub Marca(ByVal dgv As DataGridView, ByVal renglon As Integer)
         GetType(DataGridView).GetMethod("OnCellContentClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(dgv, {New DataGridViewCellEventArgs(0, renglon)})
+    End Sub
+
+    ''' <summary>
+    ''' Raises the grid's CellContentClick for the header of the check column (row -1), as .NET's grid
+    ''' does on a click there; Mono's raises it for rows only.
+    ''' </summary>
+    Public Shared Sub Encabezado(ByVal dgv As DataGridView)
+        Dim evento As Object = GetType(DataGridView).GetField("CellContentClickEvent", BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing)
+        Dim eventos As ComponentModel.EventHandlerList = GetType(ComponentModel.Component).GetProperty("Events", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(dgv)
+        CType(eventos(evento), DataGridViewCellEventHandler).Invoke(dgv, New DataGridViewCellEventArgs(0, -1))
     End Sub
 
     Public Shared Function Control(Of T As Windows.Forms.Control)(ByVal dialogo As Form, ByVal nombre As String) As T
