@@ -8,8 +8,9 @@ Public Class DialogosTests
     Private base As EscolarStub.Procedimientos
     Private ReadOnly cadena As String = NuevaBase(base)
 
-    Private Shared Function Grid(ByVal dialogo As Form) As DataGridView
-        Return Operador.Control(Of DataGridView)(dialogo, If(TypeOf dialogo Is FMateriaInscribirxMateria, "DGVConfirmar", "dgv_confirmar"))
+    Private Shared Function Grid(ByVal dialogo As Form, Optional ByVal nombre As String = "") As DataGridView
+        If nombre = "" Then nombre = If(TypeOf dialogo Is FMateriaInscribirxMateria, "DGVConfirmar", "dgv_confirmar")
+        Return Operador.Control(Of DataGridView)(dialogo, nombre)
     End Function
 
     Private Shared Function Renglon(ByVal dgv As DataGridView, ByVal cve_gpo As String) As Integer
@@ -18,13 +19,13 @@ Public Class DialogosTests
 
     Private Shared Function Marca(ByVal cve_gpo As String, Optional ByVal grid As String = "") As Action(Of Form)
         Return Sub(d)
-                   Dim dgv As DataGridView = If(grid = "", DialogosTests.Grid(d), Operador.Control(Of DataGridView)(d, grid))
+                   Dim dgv As DataGridView = DialogosTests.Grid(d, grid)
                    Operador.Marca(dgv, Renglon(dgv, cve_gpo))
                End Sub
     End Function
 
     Private Shared Function Encabezado(Optional ByVal grid As String = "") As Action(Of Form)
-        Return Sub(d) Operador.Encabezado(If(grid = "", DialogosTests.Grid(d), Operador.Control(Of DataGridView)(d, grid)))
+        Return Sub(d) Operador.Encabezado(DialogosTests.Grid(d, grid))
     End Function
 
     Private Shared Function Pulsa(ByVal boton As String) As Action(Of Form)
@@ -176,7 +177,7 @@ Public Class DialogosTests
         Using operador As New Operador(Marca("1011-001", "dgv_confirmar"), Marca("1012-001", "dgv_confirmar2"),
                                        Sub(d) Call New ForAll().Inserta_inscripcion_BD("200009", "1011", "001", Ciclo, "001", 1, 0, 0, New SqlConnection(cadena), False, "otro", 2013, 2024, 0, 0, 0, 0, "001", "", 0, "", False, "", False),
                                        Pulsa("b_inscribir"),
-                                       Sub(d) color_despues = Operador.Control(Of DataGridView)(d, "dgv_confirmar").Rows(0).DefaultCellStyle.BackColor)
+                                       Sub(d) color_despues = Grid(d).Rows(0).DefaultCellStyle.BackColor)
             Assert.StartsWith("inscribio=False", Ejemplo.AbreDialogo({"materias"}, cadena))
             Assert.Contains("SATURADO", operador.Mensajes(0))
         End Using
