@@ -334,8 +334,8 @@ Public Class FMateriaInscribirxHora
         End If
     End Sub
     ''' <summary>
-    ''' Only the checkbox in column 0 changes state. Checking a group paints it orange, unchecks
-    ''' every other row that is not blocking, and checks every row that shares the cell 3 key. That
+    ''' Only the MARCAR checkbox changes state. Checking a group paints it orange, unchecks
+    ''' every other row that is not blocking, and checks every row that shares the CVE_GPO_MOSTRAR key. That
     ''' way only one group, with all its schedule rows, is marked at a time. The click also stores
     ''' the values that b_inscribir needs.
     ''' </summary>
@@ -344,26 +344,25 @@ Public Class FMateriaInscribirxHora
             Exit Sub
         End If
 
-        If e.RowIndex <> -1 AndAlso e.ColumnIndex = 0 Then
+        If e.RowIndex <> -1 AndAlso e.ColumnIndex = POS_DATAGRID.MARCAR Then
             Dim hubo_error As Boolean
 
             If Not dgv_confirmar.Rows(e.RowIndex).Cells(e.ColumnIndex).ReadOnly AndAlso dgv_confirmar.Rows(e.RowIndex).Cells(e.ColumnIndex).Value = 1 Then
                 Dim i As Short = 0
                 Do
                     CType(sender, DataGridView).Rows(e.RowIndex).DefaultCellStyle.BackColor = color_marcado
-                    CType(sender, DataGridView).Rows(e.RowIndex).Cells(0).Style.BackColor = color_marcado
+                    CType(sender, DataGridView).Rows(e.RowIndex).Cells(POS_DATAGRID.MARCAR).Style.BackColor = color_marcado
                     dgv_confirmar.Rows(e.RowIndex).Selected = False 'Esto le quita el color celeste
                     dgv_confirmar.ClearSelection()
-                    Desmarca_Renglones_diferente_clave(dgv_confirmar.Rows(e.RowIndex).Cells(3).Value)
-                    MarcaDesmarca_RenglonesxClave(dgv_confirmar.Rows(e.RowIndex).Cells(3).Value, color_marcado)
+                    Desmarca_Renglones_diferente_clave(dgv_confirmar.Rows(e.RowIndex).Cells(POS_DATAGRID.CVE_GPO_MOSTRAR).Value)
+                    MarcaDesmarca_RenglonesxClave(dgv_confirmar.Rows(e.RowIndex).Cells(POS_DATAGRID.CVE_GPO_MOSTRAR).Value, color_marcado)
                     i += 1
                 Loop While i < 2
 
-                ' Cells are read by position: 1 as the subject, 2 as the group, 5 as the professor
-                ' key, 12 as the capacity and 14 as the career. The column order of DT_gridview
-                ' must keep these positions.
-                clave_materia = CType(sender, DataGridView).Rows(e.RowIndex).Cells(1).Value
-                clave_grupo = CType(sender, DataGridView).Rows(e.RowIndex).Cells(2).Value
+                ' Cells are read by their POS_DATAGRID position, which must follow the column order
+                ' of DT_gridview.
+                clave_materia = CType(sender, DataGridView).Rows(e.RowIndex).Cells(POS_DATAGRID.CVE_MAT).Value
+                clave_grupo = CType(sender, DataGridView).Rows(e.RowIndex).Cells(POS_DATAGRID.CVE_GPO).Value
                 ds_comunes = Nothing
                 es_comun = False
                 ' es_comun is recomputed for the marked group because the loading passes left it
@@ -376,14 +375,14 @@ Public Class FMateriaInscribirxHora
 
 
                 If es_comun Then
-                    cupo = CInt(CType(sender, DataGridView).Rows(e.RowIndex).Cells(12).Value)
+                    cupo = CInt(CType(sender, DataGridView).Rows(e.RowIndex).Cells(POS_DATAGRID.CAP).Value)
                 Else
-                    cupo = CInt(CType(sender, DataGridView).Rows(e.RowIndex).Cells(12).Value)
+                    cupo = CInt(CType(sender, DataGridView).Rows(e.RowIndex).Cells(POS_DATAGRID.CAP).Value)
                 End If
 
-                clave_carrera_materia_inscrita = CType(sender, DataGridView).Rows(e.RowIndex).Cells(14).Value
+                clave_carrera_materia_inscrita = CType(sender, DataGridView).Rows(e.RowIndex).Cells(POS_DATAGRID.CVE_CAR).Value
                 tipo_modalidad = Regresa_TipoModalidad_PreInscrita(clave_materia)
-                rpe_profesor = CType(sender, DataGridView).Rows(e.RowIndex).Cells(5).Value
+                rpe_profesor = CType(sender, DataGridView).Rows(e.RowIndex).Cells(POS_DATAGRID.RPE).Value
             ElseIf Not dgv_confirmar.Rows(e.RowIndex).Cells(e.ColumnIndex).ReadOnly Then
                 ' Unchecking clears every stored key. b_inscribir then finds no marked row and
                 ' asks for one.
@@ -396,11 +395,11 @@ Public Class FMateriaInscribirxHora
                 Dim i As Short = 0
                 Do
                     CType(sender, DataGridView).Rows(e.RowIndex).DefaultCellStyle.BackColor = color_desmarcado
-                    CType(sender, DataGridView).Rows(e.RowIndex).Cells(0).Style.BackColor = color_desmarcado
-                    CType(sender, DataGridView).Rows(e.RowIndex).Cells(0).Value = Nothing
+                    CType(sender, DataGridView).Rows(e.RowIndex).Cells(POS_DATAGRID.MARCAR).Style.BackColor = color_desmarcado
+                    CType(sender, DataGridView).Rows(e.RowIndex).Cells(POS_DATAGRID.MARCAR).Value = Nothing
                     dgv_confirmar.Rows(e.RowIndex).Selected = False 'Esto le quita el color celeste
                     dgv_confirmar.ClearSelection()
-                    MarcaDesmarca_RenglonesxClave(dgv_confirmar.Rows(e.RowIndex).Cells(3).Value, color_desmarcado)
+                    MarcaDesmarca_RenglonesxClave(dgv_confirmar.Rows(e.RowIndex).Cells(POS_DATAGRID.CVE_GPO_MOSTRAR).Value, color_desmarcado)
                     i += 1
                 Loop While i < 2
             Else
@@ -439,7 +438,7 @@ Public Class FMateriaInscribirxHora
     ''' <summary>
     ''' Collects every row whose checkbox is 1 into a new list, reading each row's data from
     ''' DT_gridview at the same index. This only works while the grid and the table keep the same
-    ''' order, which is why column 0 and every visible column are NotSortable. Returns False when
+    ''' order, which is why MARCAR and every visible column are NotSortable. Returns False when
     ''' nothing is marked.
     ''' </summary>
     Private Function Busca_Renglones_DataGridView_Marcados() As Boolean
@@ -451,7 +450,7 @@ Public Class FMateriaInscribirxHora
         grupo_inscrito_ret = New ArrayList
         For index As Integer = 0 To dgv_confirmar.Rows.Count - 1
 
-            If dgv_confirmar.Rows(index).Cells(0).Value = 1 Then
+            If dgv_confirmar.Rows(index).Cells(POS_DATAGRID.MARCAR).Value = 1 Then
                 Dim obj_grupo As GRUPO_INSCRITO
 
 
@@ -466,7 +465,7 @@ Public Class FMateriaInscribirxHora
     End Function
 
     Private Sub Oculta_Columnas_DataGridView(ByVal para_pruebas As Boolean)
-        dgv_confirmar.Columns(0).SortMode = DataGridViewColumnSortMode.NotSortable
+        dgv_confirmar.Columns(POS_DATAGRID.MARCAR).SortMode = DataGridViewColumnSortMode.NotSortable
         dgv_confirmar.Columns("clave_materia").Visible = False
         dgv_confirmar.Columns("clave_grupo").Visible = False
         dgv_confirmar.Columns("cve_gpo").HeaderCell.Style.Alignment = DataGridViewContentAlignment.MiddleCenter
@@ -659,32 +658,32 @@ Public Class FMateriaInscribirxHora
             Me.es_comun = False
             ds_comunes = Nothing
 
-            ds_comunes = Busca_Capacidades_Materia_ComunxGrupo_BD(Me.dgv_confirmar.Rows(i).Cells(1).Value, Me.cicloEscolar, hubo_error1, clave_carrera, Me.plan, sqlconexion, Me.dgv_confirmar.Rows(i).Cells(2).Value)
+            ds_comunes = Busca_Capacidades_Materia_ComunxGrupo_BD(Me.dgv_confirmar.Rows(i).Cells(POS_DATAGRID.CVE_MAT).Value, Me.cicloEscolar, hubo_error1, clave_carrera, Me.plan, sqlconexion, Me.dgv_confirmar.Rows(i).Cells(POS_DATAGRID.CVE_GPO).Value)
 
             If ds_comunes IsNot Nothing AndAlso ds_comunes.Tables.Count > 0 Then
                 Me.es_comun = True
 
-                ' For a common group, cell 16 is set to 0 whether Tables(2) has rows or not, and
-                ' cell 13 is not refreshed here. Saturation is then judged on the values already
-                ' in cells 12 and 13. When the flag is 1, the DataSet must hold at least three
+                ' For a common group, INS_COM is set to 0 whether Tables(2) has rows or not, and
+                ' INS is not refreshed here. Saturation is then judged on the values already
+                ' in CAP and INS. When the flag is 1, the DataSet must hold at least three
                 ' tables, or this indexer throws.
                 If ds_comunes.Tables(2) IsNot Nothing AndAlso ds_comunes.Tables(2).Rows.Count > 0 Then
-                    Me.dgv_confirmar.Rows(i).Cells(16).Value = 0
+                    Me.dgv_confirmar.Rows(i).Cells(POS_DATAGRID.INS_COM).Value = 0
                 Else
-                    Me.dgv_confirmar.Rows(i).Cells(16).Value = 0
+                    Me.dgv_confirmar.Rows(i).Cells(POS_DATAGRID.INS_COM).Value = 0
                 End If
 
                 Actualiza_Color_Saturado_y_Formato_Horario(i, Me.dgv_confirmar, Me.es_comun)
             Else
-                MCompartido.Consulta_Inscritos_Materia_Grupo_BD(Me.dgv_confirmar.Rows(i).Cells(1).Value, _
+                MCompartido.Consulta_Inscritos_Materia_Grupo_BD(Me.dgv_confirmar.Rows(i).Cells(POS_DATAGRID.CVE_MAT).Value, _
                                             Me.cicloEscolar, hubo_error1, Me.sqlconexion, Me.DT_inscritos, plan, carrera, generacion)
 
                 If Not Me.DT_inscritos Is Nothing And Not hubo_error1 Then
                     For j As Integer = 0 To Me.DT_inscritos.Rows.Count - 1
 
-                        If Me.dgv_confirmar.Rows(i).Cells(1).Value = Me.DT_inscritos.Rows(j).Item("clave_materia") AndAlso
-                           Me.dgv_confirmar.Rows(i).Cells(2).Value = Me.DT_inscritos.Rows(j).Item("clave_grupo") Then
-                            Me.dgv_confirmar.Rows(i).Cells(13).Value = Me.DT_inscritos.Rows(j).Item("inscritos")
+                        If Me.dgv_confirmar.Rows(i).Cells(POS_DATAGRID.CVE_MAT).Value = Me.DT_inscritos.Rows(j).Item("clave_materia") AndAlso
+                           Me.dgv_confirmar.Rows(i).Cells(POS_DATAGRID.CVE_GPO).Value = Me.DT_inscritos.Rows(j).Item("clave_grupo") Then
+                            Me.dgv_confirmar.Rows(i).Cells(POS_DATAGRID.INS).Value = Me.DT_inscritos.Rows(j).Item("inscritos")
 
                             Actualiza_Color_Saturado_y_Formato_Horario(i, Me.dgv_confirmar, Me.es_comun)
                             existe_cupos = True
@@ -699,10 +698,10 @@ Public Class FMateriaInscribirxHora
                     ' Inscritos becomes 0 and only the time text is reformatted, so the row is not
                     ' colored as full even when its capacity is 0.
                     If Not hubo_error1 Then
-                        Me.dgv_confirmar.Rows(i).Cells(13).Value = 0
-                        cve_gpo = Me.dgv_confirmar.Rows(i).Cells(8).Value
+                        Me.dgv_confirmar.Rows(i).Cells(POS_DATAGRID.INS).Value = 0
+                        cve_gpo = Me.dgv_confirmar.Rows(i).Cells(POS_DATAGRID.HOR).Value
                         cve_gpo = cve_gpo.Replace(".", ":")
-                        Me.dgv_confirmar.Rows(i).Cells(8).Value = cve_gpo
+                        Me.dgv_confirmar.Rows(i).Cells(POS_DATAGRID.HOR).Value = cve_gpo
                     Else
                         Return False
                     End If
@@ -715,7 +714,7 @@ Public Class FMateriaInscribirxHora
 
     ''' <summary>
     ''' A clash is any HORA state other than ESTA_FUERA_HORAS, ESTA_ANTES_HORA_INICIAL or
-    ''' ESTA_DESPUES_HORA_FINAL, and it is checked only when the days in cell 7 overlap. Red
+    ''' ESTA_DESPUES_HORA_FINAL, and it is checked only when the days in DIAS overlap. Red
     ''' overrides gray, but rows that are already red or green are not repainted. A clash also locks
     ''' every other row of the same subject and group.
     ''' </summary>
@@ -729,7 +728,7 @@ Public Class FMateriaInscribirxHora
 
                 For j As Short = 0 To Me.dgv_confirmar.Rows.Count - 1
 
-                    If MCompartido.Existe_Dias(dias, Me.dgv_confirmar.Rows(j).Cells(7).Value) Then
+                    If MCompartido.Existe_Dias(dias, Me.dgv_confirmar.Rows(j).Cells(POS_DATAGRID.DIAS).Value) Then
                         edo = MCompartido.Existe_Horario_Empalmado(Me.DT_inscripciones.Rows(i), Me.dgv_confirmar.Rows(j))
 
                         Select Case edo
@@ -746,7 +745,7 @@ Public Class FMateriaInscribirxHora
                         If empalmo Then
                             If Not Tiene_Color_Renglon(Me.dgv_confirmar.Rows(j).DefaultCellStyle.BackColor, ESTADOS_MATERIAS.EMPALMADA) Then
                                 Me.dgv_confirmar.Rows(j).DefaultCellStyle.BackColor = color_empalmado
-                                Me.dgv_confirmar.Rows(j).Cells(0).Style.BackColor = color_empalmado
+                                Me.dgv_confirmar.Rows(j).Cells(POS_DATAGRID.MARCAR).Style.BackColor = color_empalmado
                                 Me.dgv_confirmar.Rows(j).Selected = False
                                 Me.dgv_confirmar.Rows(j).ReadOnly = True
                                 For z As Short = 0 To Me.dgv_confirmar.Rows.Count - 1
@@ -755,7 +754,7 @@ Public Class FMateriaInscribirxHora
                                            Me.dgv_confirmar.Rows(j).Cells("clave_grupo").Value = Me.dgv_confirmar.Rows(z).Cells("clave_grupo").Value Then
                                             If Not Tiene_Color_Renglon(Me.dgv_confirmar.Rows(z).DefaultCellStyle.BackColor, ESTADOS_MATERIAS.EMPALMADA) Then
                                                 Me.dgv_confirmar.Rows(z).DefaultCellStyle.BackColor = color_empalmado
-                                                Me.dgv_confirmar.Rows(z).Cells(0).Style.BackColor = color_empalmado
+                                                Me.dgv_confirmar.Rows(z).Cells(POS_DATAGRID.MARCAR).Style.BackColor = color_empalmado
                                                 Me.dgv_confirmar.Rows(z).Selected = False
                                                 Me.dgv_confirmar.Rows(z).ReadOnly = True
                                             End If
@@ -899,19 +898,19 @@ Public Class FMateriaInscribirxHora
     End Sub
 
     ''' <summary>
-    ''' Checks (1) or unchecks (0) every row whose cell 3 equals the key. Orange means checked, and
+    ''' Checks (1) or unchecks (0) every row whose CVE_GPO_MOSTRAR equals the key. Orange means checked, and
     ''' any other color means unchecked.
     ''' </summary>
     Private Sub MarcaDesmarca_RenglonesxClave(ByVal clave_materia_clave_grupo As String, ByVal color_usar As Color)
         For index1 As Integer = 0 To dgv_confirmar.Rows.Count - 1
-            If dgv_confirmar.Rows(index1).Cells(3).Value = clave_materia_clave_grupo Then
+            If dgv_confirmar.Rows(index1).Cells(POS_DATAGRID.CVE_GPO_MOSTRAR).Value = clave_materia_clave_grupo Then
 
                 dgv_confirmar.Rows(index1).DefaultCellStyle.BackColor = color_usar
-                dgv_confirmar.Rows(index1).Cells(0).Style.BackColor = color_usar
+                dgv_confirmar.Rows(index1).Cells(POS_DATAGRID.MARCAR).Style.BackColor = color_usar
                 If color_usar = color_marcado Then
-                    dgv_confirmar.Rows(index1).Cells(0).Value = 1
+                    dgv_confirmar.Rows(index1).Cells(POS_DATAGRID.MARCAR).Value = 1
                 Else
-                    dgv_confirmar.Rows(index1).Cells(0).Value = 0
+                    dgv_confirmar.Rows(index1).Cells(POS_DATAGRID.MARCAR).Value = 0
                 End If
 
                 dgv_confirmar.Rows(index1).Selected = False 'Esto le quita el color celeste
@@ -922,11 +921,11 @@ Public Class FMateriaInscribirxHora
 
     Private Sub Desmarca_Renglones_diferente_clave(ByVal clave_materia_clave_grupo As String)
         For index1 As Integer = 0 To dgv_confirmar.Rows.Count - 1
-            If Not Tiene_Color_Renglon(dgv_confirmar(0, index1).Style.BackColor, ESTADOS_MATERIAS.MARCADA) Then
-                If CType(dgv_confirmar.Rows(index1).Cells(3).Value, String) <> clave_materia_clave_grupo Then
+            If Not Tiene_Color_Renglon(dgv_confirmar(POS_DATAGRID.MARCAR, index1).Style.BackColor, ESTADOS_MATERIAS.MARCADA) Then
+                If CType(dgv_confirmar.Rows(index1).Cells(POS_DATAGRID.CVE_GPO_MOSTRAR).Value, String) <> clave_materia_clave_grupo Then
                     dgv_confirmar.Rows(index1).DefaultCellStyle.BackColor = color_desmarcado
-                    dgv_confirmar.Rows(index1).Cells(0).Style.BackColor = color_desmarcado
-                    dgv_confirmar.Rows(index1).Cells(0).Value = 0
+                    dgv_confirmar.Rows(index1).Cells(POS_DATAGRID.MARCAR).Style.BackColor = color_desmarcado
+                    dgv_confirmar.Rows(index1).Cells(POS_DATAGRID.MARCAR).Value = 0
                     dgv_confirmar.Rows(index1).Selected = False 'Esto le quita el color celeste
                     dgv_confirmar.ClearSelection()
                 End If
@@ -996,15 +995,15 @@ Public Class FMateriaInscribirxHora
     End Function
 
     ''' <summary>
-    ''' Locks cells 12 and 13 of gray rows, and never touches orange rows. Any exception, such as a
+    ''' Locks CAP and INS of gray rows, and never touches orange rows. Any exception, such as a
     ''' cell of another type in the casts, shows "Indice Fuera de Rango" and ends the pass.
     ''' </summary>
     Private Sub Poner_SoloLectura_Saturados(ByRef dgv_confirmar As DataGridView)
         Try
             For index_row As Short = 0 To Me.dgv_confirmar.Rows.Count - 1
-                If Me.dgv_confirmar.Item(0, index_row).Style.BackColor = color_saturado AndAlso Me.dgv_confirmar.Item(0, index_row).Style.BackColor <> color_marcado Then
-                    If Not Me.dgv_confirmar.Item(0, index_row).ReadOnly Then
-                        Me.dgv_confirmar.Item(0, index_row).ReadOnly = False
+                If Me.dgv_confirmar.Item(POS_DATAGRID.MARCAR, index_row).Style.BackColor = color_saturado AndAlso Me.dgv_confirmar.Item(POS_DATAGRID.MARCAR, index_row).Style.BackColor <> color_marcado Then
+                    If Not Me.dgv_confirmar.Item(POS_DATAGRID.MARCAR, index_row).ReadOnly Then
+                        Me.dgv_confirmar.Item(POS_DATAGRID.MARCAR, index_row).ReadOnly = False
                     End If
                 End If
                 For index_columna As Short = 1 To Me.dgv_confirmar.Columns.Count - 1
@@ -1015,14 +1014,14 @@ Public Class FMateriaInscribirxHora
                     End If
                 Next
 
-                If Me.dgv_confirmar.Item(12, index_row).Style.BackColor = color_saturado AndAlso Me.dgv_confirmar.Item(12, index_row).Style.BackColor <> color_marcado Then
-                    If Not CType(Me.dgv_confirmar.Item(12, index_row), DataGridViewTextBoxCell).ReadOnly Then
-                        CType(Me.dgv_confirmar.Item(12, index_row), DataGridViewTextBoxCell).ReadOnly = True
+                If Me.dgv_confirmar.Item(POS_DATAGRID.CAP, index_row).Style.BackColor = color_saturado AndAlso Me.dgv_confirmar.Item(POS_DATAGRID.CAP, index_row).Style.BackColor <> color_marcado Then
+                    If Not CType(Me.dgv_confirmar.Item(POS_DATAGRID.CAP, index_row), DataGridViewTextBoxCell).ReadOnly Then
+                        CType(Me.dgv_confirmar.Item(POS_DATAGRID.CAP, index_row), DataGridViewTextBoxCell).ReadOnly = True
                     End If
                 End If
-                If Me.dgv_confirmar.Item(13, index_row).Style.BackColor = color_saturado AndAlso Me.dgv_confirmar.Item(13, index_row).Style.BackColor <> color_marcado Then
-                    If Not CType(Me.dgv_confirmar.Item(13, index_row), DataGridViewTextBoxCell).ReadOnly Then
-                        CType(Me.dgv_confirmar.Item(13, index_row), DataGridViewTextBoxCell).ReadOnly = True
+                If Me.dgv_confirmar.Item(POS_DATAGRID.INS, index_row).Style.BackColor = color_saturado AndAlso Me.dgv_confirmar.Item(POS_DATAGRID.INS, index_row).Style.BackColor <> color_marcado Then
+                    If Not CType(Me.dgv_confirmar.Item(POS_DATAGRID.INS, index_row), DataGridViewTextBoxCell).ReadOnly Then
+                        CType(Me.dgv_confirmar.Item(POS_DATAGRID.INS, index_row), DataGridViewTextBoxCell).ReadOnly = True
                     End If
                 End If
             Next
@@ -1032,64 +1031,64 @@ Public Class FMateriaInscribirxHora
     End Sub
 
     ''' <summary>
-    ''' Locks the display cells 3, 4, 6, 7, 8, 11, 12 and 13 of every row that is not orange. Rows
+    ''' Locks the display cells CVE_GPO_MOSTRAR, MAT, PROF, DIAS, HOR, SALON, CAP and INS of every row that is not orange. Rows
     ''' that are not red, gray or green keep an editable checkbox.
     ''' </summary>
     Private Sub Poner_SoloLectura_Campos(ByRef dgv_confirmar As DataGridView)
         Try
             For index_row As Short = 0 To Me.dgv_confirmar.Rows.Count - 1
-                If Not Tiene_Color_Renglon(Me.dgv_confirmar.Item(0, index_row).Style.BackColor, ESTADOS_MATERIAS.MARCADA) Then
-                    If Me.dgv_confirmar.Item(0, index_row).ReadOnly Then
-                        Me.dgv_confirmar.Item(0, index_row).ReadOnly = False
+                If Not Tiene_Color_Renglon(Me.dgv_confirmar.Item(POS_DATAGRID.MARCAR, index_row).Style.BackColor, ESTADOS_MATERIAS.MARCADA) Then
+                    If Me.dgv_confirmar.Item(POS_DATAGRID.MARCAR, index_row).ReadOnly Then
+                        Me.dgv_confirmar.Item(POS_DATAGRID.MARCAR, index_row).ReadOnly = False
 
                     End If
                 End If
 
-                If Me.dgv_confirmar.Item(12, index_row).Style.BackColor <> color_marcado Then
-                    If Not CType(Me.dgv_confirmar.Item(12, index_row), DataGridViewTextBoxCell).ReadOnly Then
-                        CType(Me.dgv_confirmar.Item(12, index_row), DataGridViewTextBoxCell).ReadOnly = True
+                If Me.dgv_confirmar.Item(POS_DATAGRID.CAP, index_row).Style.BackColor <> color_marcado Then
+                    If Not CType(Me.dgv_confirmar.Item(POS_DATAGRID.CAP, index_row), DataGridViewTextBoxCell).ReadOnly Then
+                        CType(Me.dgv_confirmar.Item(POS_DATAGRID.CAP, index_row), DataGridViewTextBoxCell).ReadOnly = True
                     End If
                 End If
 
-                If Me.dgv_confirmar.Item(13, index_row).Style.BackColor <> color_marcado Then
-                    If Not CType(Me.dgv_confirmar.Item(13, index_row), DataGridViewTextBoxCell).ReadOnly Then
-                        CType(Me.dgv_confirmar.Item(13, index_row), DataGridViewTextBoxCell).ReadOnly = True
+                If Me.dgv_confirmar.Item(POS_DATAGRID.INS, index_row).Style.BackColor <> color_marcado Then
+                    If Not CType(Me.dgv_confirmar.Item(POS_DATAGRID.INS, index_row), DataGridViewTextBoxCell).ReadOnly Then
+                        CType(Me.dgv_confirmar.Item(POS_DATAGRID.INS, index_row), DataGridViewTextBoxCell).ReadOnly = True
                     End If
                 End If
 
-                If Me.dgv_confirmar.Item(3, index_row).Style.BackColor <> color_marcado Then
-                    If Not CType(Me.dgv_confirmar.Item(3, index_row), DataGridViewTextBoxCell).ReadOnly Then
-                        CType(Me.dgv_confirmar.Item(3, index_row), DataGridViewTextBoxCell).ReadOnly = True
+                If Me.dgv_confirmar.Item(POS_DATAGRID.CVE_GPO_MOSTRAR, index_row).Style.BackColor <> color_marcado Then
+                    If Not CType(Me.dgv_confirmar.Item(POS_DATAGRID.CVE_GPO_MOSTRAR, index_row), DataGridViewTextBoxCell).ReadOnly Then
+                        CType(Me.dgv_confirmar.Item(POS_DATAGRID.CVE_GPO_MOSTRAR, index_row), DataGridViewTextBoxCell).ReadOnly = True
                     End If
                 End If
 
-                If Me.dgv_confirmar.Item(6, index_row).Style.BackColor <> color_marcado Then
-                    If Not CType(Me.dgv_confirmar.Item(6, index_row), DataGridViewTextBoxCell).ReadOnly Then
-                        CType(Me.dgv_confirmar.Item(6, index_row), DataGridViewTextBoxCell).ReadOnly = True
+                If Me.dgv_confirmar.Item(POS_DATAGRID.PROF, index_row).Style.BackColor <> color_marcado Then
+                    If Not CType(Me.dgv_confirmar.Item(POS_DATAGRID.PROF, index_row), DataGridViewTextBoxCell).ReadOnly Then
+                        CType(Me.dgv_confirmar.Item(POS_DATAGRID.PROF, index_row), DataGridViewTextBoxCell).ReadOnly = True
                     End If
                 End If
 
-                If Me.dgv_confirmar.Item(7, index_row).Style.BackColor <> color_marcado Then
-                    If Not CType(Me.dgv_confirmar.Item(7, index_row), DataGridViewTextBoxCell).ReadOnly Then
-                        CType(Me.dgv_confirmar.Item(7, index_row), DataGridViewTextBoxCell).ReadOnly = True
+                If Me.dgv_confirmar.Item(POS_DATAGRID.DIAS, index_row).Style.BackColor <> color_marcado Then
+                    If Not CType(Me.dgv_confirmar.Item(POS_DATAGRID.DIAS, index_row), DataGridViewTextBoxCell).ReadOnly Then
+                        CType(Me.dgv_confirmar.Item(POS_DATAGRID.DIAS, index_row), DataGridViewTextBoxCell).ReadOnly = True
                     End If
                 End If
 
-                If Me.dgv_confirmar.Item(8, index_row).Style.BackColor <> color_marcado Then
-                    If Not CType(Me.dgv_confirmar.Item(8, index_row), DataGridViewTextBoxCell).ReadOnly Then
-                        CType(Me.dgv_confirmar.Item(8, index_row), DataGridViewTextBoxCell).ReadOnly = True
+                If Me.dgv_confirmar.Item(POS_DATAGRID.HOR, index_row).Style.BackColor <> color_marcado Then
+                    If Not CType(Me.dgv_confirmar.Item(POS_DATAGRID.HOR, index_row), DataGridViewTextBoxCell).ReadOnly Then
+                        CType(Me.dgv_confirmar.Item(POS_DATAGRID.HOR, index_row), DataGridViewTextBoxCell).ReadOnly = True
                     End If
                 End If
 
-                If Me.dgv_confirmar.Item(11, index_row).Style.BackColor <> color_marcado Then
-                    If Not CType(Me.dgv_confirmar.Item(11, index_row), DataGridViewTextBoxCell).ReadOnly Then
-                        CType(Me.dgv_confirmar.Item(11, index_row), DataGridViewTextBoxCell).ReadOnly = True
+                If Me.dgv_confirmar.Item(POS_DATAGRID.SALON, index_row).Style.BackColor <> color_marcado Then
+                    If Not CType(Me.dgv_confirmar.Item(POS_DATAGRID.SALON, index_row), DataGridViewTextBoxCell).ReadOnly Then
+                        CType(Me.dgv_confirmar.Item(POS_DATAGRID.SALON, index_row), DataGridViewTextBoxCell).ReadOnly = True
                     End If
                 End If
 
-                If Me.dgv_confirmar.Item(4, index_row).Style.BackColor <> color_marcado Then
-                    If Not CType(Me.dgv_confirmar.Item(4, index_row), DataGridViewTextBoxCell).ReadOnly Then
-                        CType(Me.dgv_confirmar.Item(4, index_row), DataGridViewTextBoxCell).ReadOnly = True
+                If Me.dgv_confirmar.Item(POS_DATAGRID.MAT, index_row).Style.BackColor <> color_marcado Then
+                    If Not CType(Me.dgv_confirmar.Item(POS_DATAGRID.MAT, index_row), DataGridViewTextBoxCell).ReadOnly Then
+                        CType(Me.dgv_confirmar.Item(POS_DATAGRID.MAT, index_row), DataGridViewTextBoxCell).ReadOnly = True
                     End If
                 End If
             Next
@@ -1153,7 +1152,7 @@ Public Class FMateriaInscribirxHora
                     If Me.dgv_confirmar.Rows(j).Cells("clave_materia").Value = clave_materia_inscrita Then
                         If Not Tiene_Color_Renglon(Me.dgv_confirmar.Rows(j).DefaultCellStyle.BackColor, ESTADOS_MATERIAS.INSCRITA) Then
                             Me.dgv_confirmar.Rows(j).DefaultCellStyle.BackColor = color_inscrito
-                            Me.dgv_confirmar.Rows(j).Cells(0).Style.BackColor = color_inscrito
+                            Me.dgv_confirmar.Rows(j).Cells(POS_DATAGRID.MARCAR).Style.BackColor = color_inscrito
                             Me.dgv_confirmar.Rows(j).Selected = False
                             Me.dgv_confirmar.Rows(j).ReadOnly = True
                         End If
@@ -1165,33 +1164,33 @@ Public Class FMateriaInscribirxHora
     End Function
 
     ''' <summary>
-    ''' Every "." in cell 8 is turned into ":", so "7.00" is shown as "7:00". Running it a second
+    ''' Every "." in HOR is turned into ":", so "7.00" is shown as "7:00". Running it a second
     ''' time changes nothing.
     ''' </summary>
     Private Sub Actualiza_Color_Saturado_y_Formato_Horario(ByVal i As Integer, ByRef dgv_confirmar As DataGridView, ByVal es_comun As Boolean)
         Dim horario As String = ""
 
-        horario = dgv_confirmar.Rows(i).Cells(8).Value
+        horario = dgv_confirmar.Rows(i).Cells(POS_DATAGRID.HOR).Value
 
         horario = horario.Replace(".", ":")
-        dgv_confirmar.Rows(i).Cells(8).Value = horario
+        dgv_confirmar.Rows(i).Cells(POS_DATAGRID.HOR).Value = horario
 
         Dim inscritos As Short = 0
         Dim capacidad As Short = 0
 
         If es_comun Then
-            If dgv_confirmar.Rows(i).Cells(13).Value IsNot DBNull.Value Then
-                inscritos = dgv_confirmar.Rows(i).Cells(13).Value
+            If dgv_confirmar.Rows(i).Cells(POS_DATAGRID.INS).Value IsNot DBNull.Value Then
+                inscritos = dgv_confirmar.Rows(i).Cells(POS_DATAGRID.INS).Value
             End If
-            If dgv_confirmar.Rows(i).Cells(12).Value IsNot DBNull.Value Then
-                capacidad = CType(dgv_confirmar.Rows(i).Cells(12).Value, Short)
+            If dgv_confirmar.Rows(i).Cells(POS_DATAGRID.CAP).Value IsNot DBNull.Value Then
+                capacidad = CType(dgv_confirmar.Rows(i).Cells(POS_DATAGRID.CAP).Value, Short)
             End If
         Else
-            If dgv_confirmar.Rows(i).Cells(13).Value IsNot DBNull.Value Then
-                inscritos = dgv_confirmar.Rows(i).Cells(13).Value
+            If dgv_confirmar.Rows(i).Cells(POS_DATAGRID.INS).Value IsNot DBNull.Value Then
+                inscritos = dgv_confirmar.Rows(i).Cells(POS_DATAGRID.INS).Value
             End If
-            If dgv_confirmar.Rows(i).Cells(12).Value IsNot DBNull.Value Then
-                capacidad = CType(dgv_confirmar.Rows(i).Cells(12).Value, Short)
+            If dgv_confirmar.Rows(i).Cells(POS_DATAGRID.CAP).Value IsNot DBNull.Value Then
+                capacidad = CType(dgv_confirmar.Rows(i).Cells(POS_DATAGRID.CAP).Value, Short)
             End If
         End If
 
@@ -1199,11 +1198,11 @@ Public Class FMateriaInscribirxHora
         ' not. A DBNull capacity was stored as 0 at load, so such a group always counts as full.
         ' Both values are Short, so a count above 32767 throws on assignment.
         If inscritos >= capacidad Then
-            dgv_confirmar.Rows(i).Cells(13).Style.BackColor = color_saturado
-            dgv_confirmar.Rows(i).Cells(0).Style.BackColor = color_saturado
+            dgv_confirmar.Rows(i).Cells(POS_DATAGRID.INS).Style.BackColor = color_saturado
+            dgv_confirmar.Rows(i).Cells(POS_DATAGRID.MARCAR).Style.BackColor = color_saturado
             dgv_confirmar.Rows(i).DefaultCellStyle.BackColor = color_saturado
-            If dgv_confirmar.Rows(i).Cells(0).Value = 1 Then
-                dgv_confirmar.Rows(i).Cells(0).Value = 0
+            If dgv_confirmar.Rows(i).Cells(POS_DATAGRID.MARCAR).Value = 1 Then
+                dgv_confirmar.Rows(i).Cells(POS_DATAGRID.MARCAR).Value = 0
             End If
             dgv_confirmar.Rows(i).Selected = False 'Esto le quita el color celeste
             dgv_confirmar.Rows(i).ReadOnly = True
@@ -1211,7 +1210,7 @@ Public Class FMateriaInscribirxHora
         ' Any row whose checkbox color is neither orange nor color_desmarcado is locked here,
         ' whether it is full or not. A row keeps an editable checkbox only while it carries one of
         ' those two colors.
-        If dgv_confirmar.Rows(i).Cells(0).Style.BackColor <> color_marcado AndAlso dgv_confirmar.Rows(i).Cells(0).Style.BackColor <> color_desmarcado Then
+        If dgv_confirmar.Rows(i).Cells(POS_DATAGRID.MARCAR).Style.BackColor <> color_marcado AndAlso dgv_confirmar.Rows(i).Cells(POS_DATAGRID.MARCAR).Style.BackColor <> color_desmarcado Then
             dgv_confirmar.Rows(i).ReadOnly = True
         End If
     End Sub
@@ -1294,7 +1293,7 @@ Public Class FMateriaInscribirxHora
                 ancho_extra = obj_row.Height
                 ' Enables Inscribir when any row still has an editable checkbox. Load has already
                 ' enabled the button before this point.
-                If Not obj_row.Cells(0).ReadOnly Then
+                If Not obj_row.Cells(POS_DATAGRID.MARCAR).ReadOnly Then
                     b_inscribir.Enabled = True
                 End If
             Next

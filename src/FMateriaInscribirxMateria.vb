@@ -346,13 +346,13 @@ registra_error:
 
             If Not renglon_marcados Then Continue For
 
-            ' IIf evaluates both branches. The row counts as saturated if column 3, 13 or 16
-            ' carries the saturated colour; otherwise the colour of checkbox column 0 decides.
-            RENGLON_ES_SATURADO = IIf(Me.DGVConfirmar.Item(3, ronda_evitar_inscribir).Style.BackColor = Me.colorSaturado OrElse _
-                                 Me.DGVConfirmar.Item(13, ronda_evitar_inscribir).Style.BackColor = Me.colorSaturado OrElse _
-                                 Me.DGVConfirmar.Item(16, ronda_evitar_inscribir).Style.BackColor = Me.colorSaturado, _
+            ' IIf evaluates both branches. The row counts as saturated if CVE_GPO_MOSTRAR, INS or
+            ' INS_COM carries the saturated colour; otherwise the colour of the MARCAR checkbox decides.
+            RENGLON_ES_SATURADO = IIf(Me.DGVConfirmar.Item(POS_DATAGRID.CVE_GPO_MOSTRAR, ronda_evitar_inscribir).Style.BackColor = Me.colorSaturado OrElse _
+                                 Me.DGVConfirmar.Item(POS_DATAGRID.INS, ronda_evitar_inscribir).Style.BackColor = Me.colorSaturado OrElse _
+                                 Me.DGVConfirmar.Item(POS_DATAGRID.INS_COM, ronda_evitar_inscribir).Style.BackColor = Me.colorSaturado, _
                                  True, _
-                                 Me.DGVConfirmar.Item(0, ronda_evitar_inscribir).Style.BackColor = Me.colorSaturado)
+                                 Me.DGVConfirmar.Item(POS_DATAGRID.MARCAR, ronda_evitar_inscribir).Style.BackColor = Me.colorSaturado)
 
             If RENGLON_ES_SATURADO Then
                 renglon_saturado += 1
@@ -361,11 +361,11 @@ registra_error:
                 GoTo ACTUALIZAR_ERRORES
             End If
 
-            renglon_empalmados = IIf(Me.DGVConfirmar.Item(3, ronda_evitar_inscribir).Style.BackColor = Me.colorEmpalmado OrElse _
-                                 Me.DGVConfirmar.Item(13, ronda_evitar_inscribir).Style.BackColor = Me.colorEmpalmado OrElse _
-                                 Me.DGVConfirmar.Item(16, ronda_evitar_inscribir).Style.BackColor = Me.colorEmpalmado, _
+            renglon_empalmados = IIf(Me.DGVConfirmar.Item(POS_DATAGRID.CVE_GPO_MOSTRAR, ronda_evitar_inscribir).Style.BackColor = Me.colorEmpalmado OrElse _
+                                 Me.DGVConfirmar.Item(POS_DATAGRID.INS, ronda_evitar_inscribir).Style.BackColor = Me.colorEmpalmado OrElse _
+                                 Me.DGVConfirmar.Item(POS_DATAGRID.INS_COM, ronda_evitar_inscribir).Style.BackColor = Me.colorEmpalmado, _
                                  True, _
-                                 Me.DGVConfirmar.Item(0, ronda_evitar_inscribir).Style.BackColor = Me.colorEmpalmado)
+                                 Me.DGVConfirmar.Item(POS_DATAGRID.MARCAR, ronda_evitar_inscribir).Style.BackColor = Me.colorEmpalmado)
 
             If renglon_empalmados Then
                 renglon_empalmado += 1
@@ -413,10 +413,10 @@ ACTUALIZAR_ERRORES:
     Private Sub dgv_confirmar_CellContentClick(ByVal sender As System.Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles DGVConfirmar.CellContentClick
 
         If Me.bandera_iniciar_validaciones = True Then
-            If e.ColumnIndex = 0 Then
+            If e.ColumnIndex = POS_DATAGRID.MARCAR Then
                 If e.RowIndex <> -1 AndAlso Not CType(sender, DataGridView).Rows(e.RowIndex).ReadOnly AndAlso Not DGVConfirmar.Rows(e.RowIndex).Cells(e.ColumnIndex).ReadOnly Then
                     Dim colorRenglon As Color = CType(sender, DataGridView).Rows(e.RowIndex).DefaultCellStyle.BackColor
-                    Dim solicitudes As Short = CType(sender, DataGridView).Rows(e.RowIndex).Cells(17).Value.ToString
+                    Dim solicitudes As Short = CType(sender, DataGridView).Rows(e.RowIndex).Cells(POS_DATAGRID.SOLICITUDES).Value.ToString
                     ' A saturated row cannot be checked: its box is reset and a notice explains
                     ' why.
                     If EsSeleccionSaturada(colorRenglon, solicitudes) Then
@@ -431,38 +431,37 @@ ACTUALIZAR_ERRORES:
                         ' The loop body runs exactly twice (xt 0, then 1).
                         Do
                             CType(sender, DataGridView).Rows(e.RowIndex).DefaultCellStyle.BackColor = Me.colorMarcado
-                            CType(sender, DataGridView).Rows(e.RowIndex).Cells(0).Style.BackColor = Me.colorMarcado
+                            CType(sender, DataGridView).Rows(e.RowIndex).Cells(POS_DATAGRID.MARCAR).Style.BackColor = Me.colorMarcado
                             Me.DGVConfirmar.Rows(e.RowIndex).Selected = False
                             Me.DGVConfirmar.ClearSelection()
                             ' Every other free row with a different Clave y Grupo is cleared
-                            ' first. Then every row sharing this column 3 key is checked, so an
+                            ' first. Then every row sharing this CVE_GPO_MOSTRAR key is checked, so an
                             ' English group spread over several day/hour rows is marked as a
                             ' whole.
-                            Me.Desmarca_Renglones_diferente_clave(Me.DGVConfirmar.Rows(e.RowIndex).Cells(3).Value)
-                            Me.MarcaDesmarca_RenglonesxClave(Me.DGVConfirmar.Rows(e.RowIndex).Cells(3).Value, Me.colorMarcado)
+                            Me.Desmarca_Renglones_diferente_clave(Me.DGVConfirmar.Rows(e.RowIndex).Cells(POS_DATAGRID.CVE_GPO_MOSTRAR).Value)
+                            Me.MarcaDesmarca_RenglonesxClave(Me.DGVConfirmar.Rows(e.RowIndex).Cells(POS_DATAGRID.CVE_GPO_MOSTRAR).Value, Me.colorMarcado)
                             xt += 1
                             'variables usadas para realizar la inscripcion
                         Loop While xt <= 1
-                        ' The cell indices follow the column order used in
-                        ' Oculta_Columnas_DataGridView. The values are kept in fields for the
-                        ' enrollment step.
-                        hora_inicio_inscribir = CType(sender, DataGridView).Rows(e.RowIndex).Cells(9).Value
-                        hora_final_inscribir = CType(sender, DataGridView).Rows(e.RowIndex).Cells(10).Value
-                        dias_inscribir = CType(sender, DataGridView).Rows(e.RowIndex).Cells(7).Value
-                        clave_grupo = CType(sender, DataGridView).Rows(e.RowIndex).Cells(2).Value
-                        vigencia_i = CType(sender, DataGridView).Rows(e.RowIndex).Cells(21).Value
-                        vigencia_f = CType(sender, DataGridView).Rows(e.RowIndex).Cells(22).Value
-                        modular = CStr(CType(sender, DataGridView).Rows(e.RowIndex).Cells(23).Value)
+                        ' The cells are read by their POS_DATAGRID position. The values are kept in
+                        ' fields for the enrollment step.
+                        hora_inicio_inscribir = CType(sender, DataGridView).Rows(e.RowIndex).Cells(POS_DATAGRID.HINI).Value
+                        hora_final_inscribir = CType(sender, DataGridView).Rows(e.RowIndex).Cells(POS_DATAGRID.HFIN).Value
+                        dias_inscribir = CType(sender, DataGridView).Rows(e.RowIndex).Cells(POS_DATAGRID.DIAS).Value
+                        clave_grupo = CType(sender, DataGridView).Rows(e.RowIndex).Cells(POS_DATAGRID.CVE_GPO).Value
+                        vigencia_i = CType(sender, DataGridView).Rows(e.RowIndex).Cells(POS_DATAGRID.VIGENCIA_I).Value
+                        vigencia_f = CType(sender, DataGridView).Rows(e.RowIndex).Cells(POS_DATAGRID.VIGENCIA_F).Value
+                        modular = CStr(CType(sender, DataGridView).Rows(e.RowIndex).Cells(POS_DATAGRID.MODULAR).Value)
                         If Me.es_comun Then
-                            cupo = CInt(CType(sender, DataGridView).Rows(e.RowIndex).Cells(12).Value)
+                            cupo = CInt(CType(sender, DataGridView).Rows(e.RowIndex).Cells(POS_DATAGRID.CAP).Value)
                         Else
-                            cupo = CInt(CType(sender, DataGridView).Rows(e.RowIndex).Cells(12).Value)
+                            cupo = CInt(CType(sender, DataGridView).Rows(e.RowIndex).Cells(POS_DATAGRID.CAP).Value)
                         End If
-                        clave_carrera_materia_inscrita = CType(sender, DataGridView).Rows(e.RowIndex).Cells(14).Value
-                        rpe_profesor = CType(sender, DataGridView).Rows(e.RowIndex).Cells(5).Value
-                        clave_paquete = CType(sender, DataGridView).Rows(e.RowIndex).Cells(19).Value
-                        ' objIdioma is set only from the text shown in column 6.
-                        If CStr(CType(sender, DataGridView).Rows(e.RowIndex).Cells(6).Value).Contains("Idioma inglés") Then
+                        clave_carrera_materia_inscrita = CType(sender, DataGridView).Rows(e.RowIndex).Cells(POS_DATAGRID.CVE_CAR).Value
+                        rpe_profesor = CType(sender, DataGridView).Rows(e.RowIndex).Cells(POS_DATAGRID.RPE).Value
+                        clave_paquete = CType(sender, DataGridView).Rows(e.RowIndex).Cells(POS_DATAGRID.CVE_PAQUETE).Value
+                        ' objIdioma is set only from the text shown in PROF.
+                        If CStr(CType(sender, DataGridView).Rows(e.RowIndex).Cells(POS_DATAGRID.PROF).Value).Contains("Idioma inglés") Then
                             objIdioma = IDIOMA.INGLES
                         Else
                             objIdioma = IDIOMA.NO_SE
@@ -482,7 +481,7 @@ ACTUALIZAR_ERRORES:
                         clave_paquete = ""
                         Dim xk As Short = 0
                         Do
-                            Me.MarcaDesmarca_RenglonesxClave(Me.DGVConfirmar.Rows(e.RowIndex).Cells(3).Value, MCompartido.color_desmarcado)
+                            Me.MarcaDesmarca_RenglonesxClave(Me.DGVConfirmar.Rows(e.RowIndex).Cells(POS_DATAGRID.CVE_GPO_MOSTRAR).Value, MCompartido.color_desmarcado)
                             xk += 1
                         Loop While xk <= 1
                         objIdioma = IDIOMA.NO_SE
@@ -546,30 +545,30 @@ ACTUALIZAR_ERRORES:
         Dim x As Short
         Try
             For x = 0 To Me.DGVConfirmar.Rows.Count - 1
-                If Me.DGVConfirmar.Item(0, x).Style.BackColor <> Me.colorSaturado AndAlso _
-                Me.DGVConfirmar.Item(0, x).Style.BackColor <> Me.colorEmpalmado Then
-                    If Me.DGVConfirmar.Item(0, x).ReadOnly = True Then
-                        Me.DGVConfirmar.Item(0, x).ReadOnly = False
+                If Me.DGVConfirmar.Item(POS_DATAGRID.MARCAR, x).Style.BackColor <> Me.colorSaturado AndAlso _
+                Me.DGVConfirmar.Item(POS_DATAGRID.MARCAR, x).Style.BackColor <> Me.colorEmpalmado Then
+                    If Me.DGVConfirmar.Item(POS_DATAGRID.MARCAR, x).ReadOnly = True Then
+                        Me.DGVConfirmar.Item(POS_DATAGRID.MARCAR, x).ReadOnly = False
                     End If
                 End If
                 Dim y As Short
                 For y = 1 To Me.DGVConfirmar.Rows.Count - 1
-                    If Me.DGVConfirmar.Item(0, x).Style.BackColor <> Me.colorSaturado AndAlso _
-                                Me.DGVConfirmar.Item(0, x).Style.BackColor <> Me.colorEmpalmado Then
+                    If Me.DGVConfirmar.Item(POS_DATAGRID.MARCAR, x).Style.BackColor <> Me.colorSaturado AndAlso _
+                                Me.DGVConfirmar.Item(POS_DATAGRID.MARCAR, x).Style.BackColor <> Me.colorEmpalmado Then
                         If CType(Me.DGVConfirmar.Item(y, x), DataGridViewTextBoxCell).ReadOnly = False Then
                             CType(Me.DGVConfirmar.Item(y, x), DataGridViewTextBoxCell).ReadOnly = True
                         End If
                     End If
                 Next
 
-                If Me.DGVConfirmar.Item(0, x).Style.BackColor <> Me.colorSaturado AndAlso _
-                    Me.DGVConfirmar.Item(0, x).Style.BackColor <> Me.colorEmpalmado Then
+                If Me.DGVConfirmar.Item(POS_DATAGRID.MARCAR, x).Style.BackColor <> Me.colorSaturado AndAlso _
+                    Me.DGVConfirmar.Item(POS_DATAGRID.MARCAR, x).Style.BackColor <> Me.colorEmpalmado Then
                     'si no es taller lo mostramos solo de lectura
-                    If CType(Me.DGVConfirmar.Item(12, x), DataGridViewTextBoxCell).ReadOnly = False Then
-                        CType(Me.DGVConfirmar.Item(12, x), DataGridViewTextBoxCell).ReadOnly = True
+                    If CType(Me.DGVConfirmar.Item(POS_DATAGRID.CAP, x), DataGridViewTextBoxCell).ReadOnly = False Then
+                        CType(Me.DGVConfirmar.Item(POS_DATAGRID.CAP, x), DataGridViewTextBoxCell).ReadOnly = True
                     End If
-                    If CType(Me.DGVConfirmar.Item(13, x), DataGridViewTextBoxCell).ReadOnly = False Then
-                        CType(Me.DGVConfirmar.Item(13, x), DataGridViewTextBoxCell).ReadOnly = True
+                    If CType(Me.DGVConfirmar.Item(POS_DATAGRID.INS, x), DataGridViewTextBoxCell).ReadOnly = False Then
+                        CType(Me.DGVConfirmar.Item(POS_DATAGRID.INS, x), DataGridViewTextBoxCell).ReadOnly = True
                     End If
                 End If
             Next
@@ -586,9 +585,9 @@ ACTUALIZAR_ERRORES:
         Dim r As Integer
         For r = 0 To Me.DGVConfirmar.Rows.Count - 1
 
-            If Me.DGVConfirmar.Rows(r).Cells(0).Value = 1 Then
+            If Me.DGVConfirmar.Rows(r).Cells(POS_DATAGRID.MARCAR).Value = 1 Then
                 indice = r
-                idIngles = Me.DGVConfirmar.Rows(r).Cells(12).Value
+                idIngles = Me.DGVConfirmar.Rows(r).Cells(POS_DATAGRID.CAP).Value
                 Return True
             End If
         Next
@@ -604,77 +603,77 @@ ACTUALIZAR_ERRORES:
 
         'si es FALSE los datos que aparecen en horas, no muestra la informacion
         'aqui es MARCADA
-        DarFormatoColumna(Me.DGVConfirmar.Columns(0), True, 1)
+        DarFormatoColumna(Me.DGVConfirmar.Columns(POS_DATAGRID.MARCAR), True, 1)
 
         'CVE MATERIA        
-        DarFormatoColumna(Me.DGVConfirmar.Columns(1), False, 0)
+        DarFormatoColumna(Me.DGVConfirmar.Columns(POS_DATAGRID.CVE_MAT), False, 0)
 
         'GRUPO
-        DarFormatoColumna(Me.DGVConfirmar.Columns(2), False, 0)
+        DarFormatoColumna(Me.DGVConfirmar.Columns(POS_DATAGRID.CVE_GPO), False, 0)
 
         'CLAVE Y GRUPO
-        DarFormatoColumna(Me.DGVConfirmar.Columns(3), True, 1, "Clave y Grupo")
+        DarFormatoColumna(Me.DGVConfirmar.Columns(POS_DATAGRID.CVE_GPO_MOSTRAR), True, 1, "Clave y Grupo")
 
         'MATERIA
-        DarFormatoColumna(Me.DGVConfirmar.Columns(4), False, 0)
+        DarFormatoColumna(Me.DGVConfirmar.Columns(POS_DATAGRID.MAT), False, 0)
 
 
         'rpe profesor
-        DarFormatoColumna(Me.DGVConfirmar.Columns(5), False, 0)
+        DarFormatoColumna(Me.DGVConfirmar.Columns(POS_DATAGRID.RPE), False, 0)
 
 
         'profesor
-        DarFormatoColumna(Me.DGVConfirmar.Columns(6), True, 2, "Profesores")
+        DarFormatoColumna(Me.DGVConfirmar.Columns(POS_DATAGRID.PROF), True, 2, "Profesores")
 
         'dias
-        DarFormatoColumna(Me.DGVConfirmar.Columns(7), True, 1, "Dias")
+        DarFormatoColumna(Me.DGVConfirmar.Columns(POS_DATAGRID.DIAS), True, 1, "Dias")
 
         'horarios
-        DarFormatoColumna(Me.DGVConfirmar.Columns(8), True, 1, "Horarios")
+        DarFormatoColumna(Me.DGVConfirmar.Columns(POS_DATAGRID.HOR), True, 1, "Horarios")
 
         'hora inicial
-        DarFormatoColumna(Me.DGVConfirmar.Columns(9), False, 0)
+        DarFormatoColumna(Me.DGVConfirmar.Columns(POS_DATAGRID.HINI), False, 0)
 
         'hora_final
-        DarFormatoColumna(Me.DGVConfirmar.Columns(10), False, 0)
+        DarFormatoColumna(Me.DGVConfirmar.Columns(POS_DATAGRID.HFIN), False, 0)
 
         'salon
-        DarFormatoColumna(Me.DGVConfirmar.Columns(11), True, 1, "Salones")
+        DarFormatoColumna(Me.DGVConfirmar.Columns(POS_DATAGRID.SALON), True, 1, "Salones")
 
         'capacidad
-        DarFormatoColumna(Me.DGVConfirmar.Columns(12), IIf(excepcionINGLES, False, True), 1, "Cupo")
+        DarFormatoColumna(Me.DGVConfirmar.Columns(POS_DATAGRID.CAP), IIf(excepcionINGLES, False, True), 1, "Cupo")
 
         'inscritos
-        DarFormatoColumna(Me.DGVConfirmar.Columns(13), IIf(excepcionINGLES, False, True), 1, "Inscritos")
+        DarFormatoColumna(Me.DGVConfirmar.Columns(POS_DATAGRID.INS), IIf(excepcionINGLES, False, True), 1, "Inscritos")
 
         'clave_carrera
-        DarFormatoColumna(Me.DGVConfirmar.Columns(14), False, 0)
+        DarFormatoColumna(Me.DGVConfirmar.Columns(POS_DATAGRID.CVE_CAR), False, 0)
 
         'cupo_por_materia
-        DarFormatoColumna(Me.DGVConfirmar.Columns(15), False, 0)
+        DarFormatoColumna(Me.DGVConfirmar.Columns(POS_DATAGRID.CAP_COM), False, 0)
 
         'cupo real
-        DarFormatoColumna(Me.DGVConfirmar.Columns(16), False, 0)
+        DarFormatoColumna(Me.DGVConfirmar.Columns(POS_DATAGRID.INS_COM), False, 0)
 
         'cupo se infla
-        DarFormatoColumna(Me.DGVConfirmar.Columns(17), If(Me.inscripcionesAutorizaciones = 0, False, True), 1, "Solicitudes")
+        DarFormatoColumna(Me.DGVConfirmar.Columns(POS_DATAGRID.SOLICITUDES), If(Me.inscripcionesAutorizaciones = 0, False, True), 1, "Solicitudes")
 
         'cupo se infla
-        DarFormatoColumna(Me.DGVConfirmar.Columns(18), If(Me.inscripcionesAutorizaciones = 0, False, True), 1, "Sobrecupo")
+        DarFormatoColumna(Me.DGVConfirmar.Columns(POS_DATAGRID.SOBRECUPO), If(Me.inscripcionesAutorizaciones = 0, False, True), 1, "Sobrecupo")
 
-        DarFormatoColumna(Me.DGVConfirmar.Columns(19), False, 0)
+        DarFormatoColumna(Me.DGVConfirmar.Columns(POS_DATAGRID.CVE_PAQUETE), False, 0)
 
         'empalmas
-        DarFormatoColumna(Me.DGVConfirmar.Columns(20), True, 2, "Empalmada con")
+        DarFormatoColumna(Me.DGVConfirmar.Columns(POS_DATAGRID.EMPALMA), True, 2, "Empalmada con")
         Me.DGVConfirmar.Columns("empalma").AutoSizeMode = DataGridViewAutoSizeColumnMode.Fill
 
 
         'vigencia inicial
-        DarFormatoColumna(Me.DGVConfirmar.Columns(21), False, 0)
+        DarFormatoColumna(Me.DGVConfirmar.Columns(POS_DATAGRID.VIGENCIA_I), False, 0)
 
         'vigencia final
-        DarFormatoColumna(Me.DGVConfirmar.Columns(22), False, 0)
-        DarFormatoColumna(Me.DGVConfirmar.Columns(23), False, 0)
+        DarFormatoColumna(Me.DGVConfirmar.Columns(POS_DATAGRID.VIGENCIA_F), False, 0)
+        DarFormatoColumna(Me.DGVConfirmar.Columns(POS_DATAGRID.MODULAR), False, 0)
 
 
     End Sub
@@ -705,16 +704,16 @@ ACTUALIZAR_ERRORES:
 
         For Each opcionInscripcion As DataGridViewRow In Me.DGVConfirmar.Rows
             If InfoOpcionesInscripcionCargada Then
-                ' Rows are matched on column 1 (subject) and column 2 (group). A row with no match
+                ' Rows are matched on CVE_MAT (subject) and CVE_GPO (group). A row with no match
                 ' keeps its inscritos value but is still coloured.
                 Dim nodoInfoOpcionInscripcion = ObtenInformacionGrupo(DTInfoOpcionesInscripcion, opcionInscripcion)
                 If nodoInfoOpcionInscripcion IsNot Nothing Then
-                    ' For common subjects, column 16 (real capacity) is zeroed before inscritos is
+                    ' For common subjects, INS_COM (real capacity) is zeroed before inscritos is
                     ' refreshed.
                     If Me.es_comun Then
-                        opcionInscripcion.Cells(16).Value = 0
+                        opcionInscripcion.Cells(POS_DATAGRID.INS_COM).Value = 0
                     End If
-                    opcionInscripcion.Cells(13).Value = nodoInfoOpcionInscripcion("inscritos")
+                    opcionInscripcion.Cells(POS_DATAGRID.INS).Value = nodoInfoOpcionInscripcion("inscritos")
                 End If
             End If
 
@@ -740,23 +739,23 @@ ACTUALIZAR_ERRORES:
     Private Function ObtenInformacionGrupo(ByVal DTInfoOpcionesInscripcion As DataTable, ByVal opcionInscripcion As DataGridViewRow) As DataRow
         Dim nodoInfoOpcionInscripcion As DataRow
         nodoInfoOpcionInscripcion = (From row As DataRow In DTInfoOpcionesInscripcion.Rows.Cast(Of Object)() _
-            Where opcionInscripcion.Cells(1).Value = row("clave_materia") _
-            AndAlso opcionInscripcion.Cells(2).Value = row("clave_grupo") _
+            Where opcionInscripcion.Cells(POS_DATAGRID.CVE_MAT).Value = row("clave_materia") _
+            AndAlso opcionInscripcion.Cells(POS_DATAGRID.CVE_GPO).Value = row("clave_grupo") _
             Select row).FirstOrDefault()
 
         Return nodoInfoOpcionInscripcion
     End Function
 
     ''' <summary>
-    ''' Column 13 holds the enrolled count. The group is full when capacity is not greater than it:
+    ''' INS holds the enrolled count. The group is full when capacity is not greater than it:
     ''' for example 30 and 30 is saturated, 30 and 29 is free. Null cells count as 0, so two nulls
     ''' also mark the group saturated.
     ''' </summary>
     Private Sub ActualizaRenglonSaturado(ByRef opcionInscripcion As DataGridViewRow)
-        Dim solicitudes As Short = If(opcionInscripcion.Cells(13).Value IsNot DBNull.Value, opcionInscripcion.Cells(13).Value, 0)
-        Dim cupo As Short = If(opcionInscripcion.Cells(12).Value IsNot DBNull.Value, opcionInscripcion.Cells(12).Value, 0)
+        Dim solicitudes As Short = If(opcionInscripcion.Cells(POS_DATAGRID.INS).Value IsNot DBNull.Value, opcionInscripcion.Cells(POS_DATAGRID.INS).Value, 0)
+        Dim cupo As Short = If(opcionInscripcion.Cells(POS_DATAGRID.CAP).Value IsNot DBNull.Value, opcionInscripcion.Cells(POS_DATAGRID.CAP).Value, 0)
         ' The horario text is shown with ':' instead of '.'.
-        opcionInscripcion.Cells(8).Value = CStr(opcionInscripcion.Cells(8).Value).Replace(".", ":")
+        opcionInscripcion.Cells(POS_DATAGRID.HOR).Value = CStr(opcionInscripcion.Cells(POS_DATAGRID.HOR).Value).Replace(".", ":")
         If cupo > solicitudes Then
             ActualizarPropiedadesRenglon(opcionInscripcion, Me.colorDesmarcado, True)
         Else
@@ -785,8 +784,8 @@ ACTUALIZAR_ERRORES:
         Dim diasMateriaInscrita As String = inscripcion.Item("dias")
 
         For Each opcionInscripcion As DataGridViewRow In DGVConfirmar.Rows
-            Dim claveGrupo As String = opcionInscripcion.Cells(2).Value
-            Dim diasGrupo As String = opcionInscripcion.Cells(7).Value
+            Dim claveGrupo As String = opcionInscripcion.Cells(POS_DATAGRID.CVE_GPO).Value
+            Dim diasGrupo As String = opcionInscripcion.Cells(POS_DATAGRID.DIAS).Value
 
             If gruposEmpalmados.Contains(claveGrupo) Then
                 ActualizarRenglonEmpalmado(opcionInscripcion, inscripcion, False)
@@ -813,7 +812,7 @@ ACTUALIZAR_ERRORES:
 
         ActualizarRenglonEmpalmado(opcionInscripcion, inscripcion, True)
 
-        Return opcionInscripcion.Cells(2).Value.ToString
+        Return opcionInscripcion.Cells(POS_DATAGRID.CVE_GPO).Value.ToString
     End Function
 
     Private Sub ActualizarRenglonEmpalmado(ByRef opcionInscripcion As DataGridViewRow, ByVal inscripcion As DataRow, ByVal colocarNombre As Boolean)
@@ -822,35 +821,35 @@ ACTUALIZAR_ERRORES:
 
         ' The group already enrolled under authorizations is shown green as "HORARIO INSCRITO"
         ' instead of red.
-        If Me.claveGrupoInscritoAutorizaciones = CStr(opcionInscripcion.Cells(2).Value) Then
+        If Me.claveGrupoInscritoAutorizaciones = CStr(opcionInscripcion.Cells(POS_DATAGRID.CVE_GPO).Value) Then
             nombreMateria = "HORARIO INSCRITO"
             colorFondo = Me.colorInscrita
             SoloVisualizarHorario()
         End If
 
         If colocarNombre Then
-            opcionInscripcion.Cells(20).Value = nombreMateria
+            opcionInscripcion.Cells(POS_DATAGRID.EMPALMA).Value = nombreMateria
         End If
 
         ActualizarPropiedadesRenglon(opcionInscripcion, colorFondo, False)
     End Sub
 
     ''' <summary>
-    ''' Every cell but checkbox column 0 is made read-only; seleccionable controls whether column
-    ''' 0 can still be edited, and any existing tick is cleared. A selectable row is not read-only
+    ''' Every cell but the MARCAR checkbox is made read-only; seleccionable controls whether
+    ''' MARCAR can still be edited, and any existing tick is cleared. A selectable row is not read-only
     ''' as a row: .NET clears the row's flag when one of its cells is made editable, Mono does not,
     ''' so the cells are set one by one.
     ''' </summary>
     Private Sub ActualizarPropiedadesRenglon(ByRef renglon As DataGridViewRow, ByVal color As Color, ByVal seleccionable As Boolean)
         renglon.DefaultCellStyle.BackColor = color
-        renglon.Cells(0).Style.BackColor = color
+        renglon.Cells(POS_DATAGRID.MARCAR).Style.BackColor = color
         renglon.Selected = False
         renglon.ReadOnly = Not seleccionable
         For Each celda As DataGridViewCell In renglon.Cells
-            celda.ReadOnly = celda.ColumnIndex > 0 OrElse Not seleccionable
+            celda.ReadOnly = celda.ColumnIndex > POS_DATAGRID.MARCAR OrElse Not seleccionable
         Next
-        If renglon.Cells(0).Value = 1 Then
-            renglon.Cells(0).Value = 0
+        If renglon.Cells(POS_DATAGRID.MARCAR).Value = 1 Then
+            renglon.Cells(POS_DATAGRID.MARCAR).Value = 0
         End If
     End Sub
 
@@ -922,7 +921,7 @@ ACTUALIZAR_ERRORES:
     ''' <summary>
     ''' Each service group becomes one row per day/hour entry, and later rows copy the first row's
     ''' values. The capacidad column holds the service id, which is why
-    ''' Busca_Renglones_DataGridView_Marcados reads idIngles from column 12 and Cupo is hidden in
+    ''' Busca_Renglones_DataGridView_Marcados reads idIngles from CAP and Cupo is hidden in
     ''' English mode.
     ''' </summary>
     Public Sub Inserta_Renglones_DataTablexCodigo_INGLES(ByVal grupoIngles As InformacionDUI.ClassDUI.GRUPOSINGLES, _
@@ -1047,19 +1046,19 @@ ACTUALIZAR_ERRORES:
     End Sub
 
     ''' <summary>
-    ''' This touches every row with the same column 3 key. The marked colour checks the box and any
+    ''' This touches every row with the same CVE_GPO_MOSTRAR key. The marked colour checks the box and any
     ''' other colour clears it.
     ''' </summary>
     Private Sub MarcaDesmarca_RenglonesxClave(ByVal clave_materia_clave_grupo As String, ByVal color As Color)
         Dim i As Integer
         For i = 0 To Me.DGVConfirmar.Rows.Count - 1
-            If Me.DGVConfirmar.Rows(i).Cells(3).Value = clave_materia_clave_grupo Then
+            If Me.DGVConfirmar.Rows(i).Cells(POS_DATAGRID.CVE_GPO_MOSTRAR).Value = clave_materia_clave_grupo Then
                 Me.DGVConfirmar.Rows(i).DefaultCellStyle.BackColor = color
-                Me.DGVConfirmar.Rows(i).Cells(0).Style.BackColor = color
+                Me.DGVConfirmar.Rows(i).Cells(POS_DATAGRID.MARCAR).Style.BackColor = color
                 If color = Me.colorMarcado Then
-                    Me.DGVConfirmar.Rows(i).Cells(0).Value = 1
+                    Me.DGVConfirmar.Rows(i).Cells(POS_DATAGRID.MARCAR).Value = 1
                 Else
-                    Me.DGVConfirmar.Rows(i).Cells(0).Value = 0
+                    Me.DGVConfirmar.Rows(i).Cells(POS_DATAGRID.MARCAR).Value = 0
                 End If
                 Me.DGVConfirmar.Rows(i).Selected = False
                 Me.DGVConfirmar.ClearSelection()
@@ -1075,12 +1074,12 @@ ACTUALIZAR_ERRORES:
         Dim i As Integer
         Dim colores_generales_diferente As Color() = New Color() {Me.colorSaturado, Me.colorEmpalmado, Me.colorInscrita}
         For i = 0 To Me.DGVConfirmar.Rows.Count - 1
-            Dim color_fondo = Me.DGVConfirmar.Item(0, i).Style.BackColor
+            Dim color_fondo = Me.DGVConfirmar.Item(POS_DATAGRID.MARCAR, i).Style.BackColor
             If Not colores_generales_diferente.Contains(color_fondo) Then 'colorEMPALMADO , SATURADAS, CLAVES DIFERENTES Y REVISAR EN INSCRITAS
-                If CStr(Me.DGVConfirmar.Rows(i).Cells(3).Value) <> clave_materia_clave_grupo.Trim Then
+                If CStr(Me.DGVConfirmar.Rows(i).Cells(POS_DATAGRID.CVE_GPO_MOSTRAR).Value) <> clave_materia_clave_grupo.Trim Then
                     Me.DGVConfirmar.Rows(i).DefaultCellStyle.BackColor = MCompartido.color_desmarcado
-                    Me.DGVConfirmar.Rows(i).Cells(0).Style.BackColor = MCompartido.color_desmarcado
-                    Me.DGVConfirmar.Rows(i).Cells(0).Value = 0
+                    Me.DGVConfirmar.Rows(i).Cells(POS_DATAGRID.MARCAR).Style.BackColor = MCompartido.color_desmarcado
+                    Me.DGVConfirmar.Rows(i).Cells(POS_DATAGRID.MARCAR).Value = 0
                     Me.DGVConfirmar.Rows(i).Selected = False
                     Me.DGVConfirmar.ClearSelection()
                 End If
@@ -1217,7 +1216,7 @@ ACTUALIZAR_ERRORES:
     End Function
 
     Private Function ValidaGrupoCambioCapacidad(ByVal i As Short) As Boolean
-        If Me.DGVConfirmar.Rows(i).Cells(13).Value >= Me.DGVConfirmar.Rows(i).Cells(12).Value Then
+        If Me.DGVConfirmar.Rows(i).Cells(POS_DATAGRID.INS).Value >= Me.DGVConfirmar.Rows(i).Cells(POS_DATAGRID.CAP).Value Then
         End If
         Return True
     End Function
@@ -1240,15 +1239,15 @@ ACTUALIZAR_ERRORES:
 
 
     ''' <summary>
-    ''' This only changes '.' to ':' in column 8. English rows get no saturation colouring and so
+    ''' This only changes '.' to ':' in HOR. English rows get no saturation colouring and so
     ''' keep ReadOnly unset.
     ''' </summary>
     Public Function Actualiza_Grupos_Saturados_INGLES(ByRef dgv_confirmar As DataGridView) As Boolean
         Dim hora As String = ""
         For x As Integer = 0 To dgv_confirmar.Rows.Count - 1
-            hora = CStr(dgv_confirmar.Rows.Item(x).Cells(8).Value)
+            hora = CStr(dgv_confirmar.Rows.Item(x).Cells(POS_DATAGRID.HOR).Value)
             hora = hora.Replace(".", ":")
-            dgv_confirmar.Rows.Item(x).Cells(8).Value = hora
+            dgv_confirmar.Rows.Item(x).Cells(POS_DATAGRID.HOR).Value = hora
         Next
 
         Return True

@@ -134,7 +134,7 @@ Partial Public Class FMateriaInscribirxMaterias
 
     ''' <summary>
     ''' Decides from cell colours, one grid at a time. A row counts only when the whole row is
-    ''' read-only. Grey (full) on cell 3, 13, 16 or 0 takes precedence over red (clashing). The
+    ''' read-only. Grey (full) on CVE_GPO_MOSTRAR, INS, INS_COM or MARCAR takes precedence over red (clashing). The
     ''' total compared with Rows.Count counts every read-only row, coloured or not. Example: 5 rows,
     ''' all read-only, 3 grey and 2 red give SATURADAS_EMPALMADAS. With 4 read-only out of 5, the
     ''' button stays visible and nothing is recorded.
@@ -146,11 +146,11 @@ Partial Public Class FMateriaInscribirxMaterias
         Dim total_empalmadas As Short = 0
         For i As Short = 0 To dgv.Rows.Count - 1
             If dgv.Rows(i).ReadOnly Then
-                If dgv(3, i).Style.BackColor = color_saturado OrElse dgv(13, i).Style.BackColor = color_saturado OrElse dgv(16, i).Style.BackColor = color_saturado OrElse _
-                dgv(0, i).Style.BackColor = color_saturado Then
+                If dgv(POS_DATAGRID.CVE_GPO_MOSTRAR, i).Style.BackColor = color_saturado OrElse dgv(POS_DATAGRID.INS, i).Style.BackColor = color_saturado OrElse dgv(POS_DATAGRID.INS_COM, i).Style.BackColor = color_saturado OrElse _
+                dgv(POS_DATAGRID.MARCAR, i).Style.BackColor = color_saturado Then
                     total_saturadas_empalmadas += 1
-                ElseIf dgv(3, i).Style.BackColor = color_empalmado OrElse dgv(13, i).Style.BackColor = color_empalmado OrElse dgv(16, i).Style.BackColor = color_empalmado OrElse _
-                    dgv(0, i).Style.BackColor = color_empalmado Then
+                ElseIf dgv(POS_DATAGRID.CVE_GPO_MOSTRAR, i).Style.BackColor = color_empalmado OrElse dgv(POS_DATAGRID.INS, i).Style.BackColor = color_empalmado OrElse dgv(POS_DATAGRID.INS_COM, i).Style.BackColor = color_empalmado OrElse _
+                    dgv(POS_DATAGRID.MARCAR, i).Style.BackColor = color_empalmado Then
                     total_empalmadas += 1
                 End If
                 total_saturadas += 1
@@ -184,7 +184,7 @@ Partial Public Class FMateriaInscribirxMaterias
 
     ''' <summary>
     ''' A check-box cell keeps its new value uncommitted until the cell is left. Committing on the
-    ''' dirty change makes Cells(0).Value hold the new state by the time CellContentClick runs.
+    ''' dirty change makes the MARCAR cell's Value hold the new state by the time CellContentClick runs.
     ''' </summary>
     Private Sub dgv_confirmar_CurrentCellDirtyStateChanged(ByVal sender As Object, ByVal e As EventArgs) Handles dgv_confirmar.CurrentCellDirtyStateChanged
         If dgv_confirmar.IsCurrentCellDirty = True Then
@@ -221,7 +221,7 @@ Partial Public Class FMateriaInscribirxMaterias
     ''' </summary>
     Private Function Busca_Renglones_DataGridView_Marcados(ByVal dgv As DataGridView) As Boolean
         For i As Integer = 0 To dgv.Rows.Count - 1
-            If dgv.Rows(i).Cells(0).Value = 1 Then
+            If dgv.Rows(i).Cells(POS_DATAGRID.MARCAR).Value = 1 Then
                 Return True
             End If
         Next
@@ -247,9 +247,9 @@ Partial Public Class FMateriaInscribirxMaterias
         ' The marked rows of the first grid are compared with those of the second by the same rule.
         For Each renglon1 As DataGridViewRow In dgv_confirmar.Rows
             For Each renglon2 As DataGridViewRow In dgv_confirmar2.Rows
-                If renglon1.Cells(0).Value = 1 AndAlso renglon2.Cells(0).Value = 1 AndAlso Existe_Dias(renglon1.Cells(7).Value, renglon2.Cells(7).Value) AndAlso _
+                If renglon1.Cells(POS_DATAGRID.MARCAR).Value = 1 AndAlso renglon2.Cells(POS_DATAGRID.MARCAR).Value = 1 AndAlso Existe_Dias(renglon1.Cells(POS_DATAGRID.DIAS).Value, renglon2.Cells(POS_DATAGRID.DIAS).Value) AndAlso _
                    Not {HORA.ESTA_FUERA_HORAS, HORA.ESTA_ANTES_HORA_INICIAL, HORA.ESTA_DESPUES_HORA_FINAL}.Contains(Existe_Horario_Empalmado(CType(renglon1.DataBoundItem, DataRowView).Row, renglon2)) Then
-                    claves_gruposxmateria &= renglon1.Cells(4).Value & vbNewLine
+                    claves_gruposxmateria &= renglon1.Cells(POS_DATAGRID.MAT).Value & vbNewLine
                 End If
             Next
         Next
@@ -292,7 +292,7 @@ Partial Public Class FMateriaInscribirxMaterias
     ''' in the order added.
     ''' </summary>
     Private Sub Oculta_Columnas_DataGridView(ByVal para_pruebas As Boolean, ByRef dgv As DataGridView)
-        dgv.Columns(0).SortMode = DataGridViewColumnSortMode.NotSortable
+        dgv.Columns(POS_DATAGRID.MARCAR).SortMode = DataGridViewColumnSortMode.NotSortable
         For Each columna As DataGridViewColumn In dgv.Columns
             columna.Visible = False
             columna.SortMode = DataGridViewColumnSortMode.NotSortable
@@ -324,7 +324,7 @@ Partial Public Class FMateriaInscribirxMaterias
 
 #Region "Funcion que actualiza los grupos saturados de la materia Ver si aun hay  cupo en los subgrupo, mientras no este SATURADO mostrarlos"
     ''' <summary>
-    ''' Writes each group's current enrolment into cell 13, matching cells 1 and 2 against
+    ''' Writes each group's current enrolment into INS, matching CVE_MAT and CVE_GPO against
     ''' clave_materia and clave_grupo of DT_inscritos. It then re-runs the saturation check on every
     ''' row. Returns False only when the query reports an error; an empty result is not an error.
     ''' </summary>
@@ -337,18 +337,18 @@ Partial Public Class FMateriaInscribirxMaterias
             For i As Integer = 0 To dgv.Rows.Count - 1
                 clave_grupo_saturado = False
                 For j As Integer = 0 To DT_inscritos.Rows.Count - 1
-                    If dgv.Rows(i).Cells(1).Value = DT_inscritos.Rows(j)("clave_materia") AndAlso dgv.Rows(i).Cells(2).Value = DT_inscritos.Rows(j)("clave_grupo") Then
+                    If dgv.Rows(i).Cells(POS_DATAGRID.CVE_MAT).Value = DT_inscritos.Rows(j)("clave_materia") AndAlso dgv.Rows(i).Cells(POS_DATAGRID.CVE_GPO).Value = DT_inscritos.Rows(j)("clave_grupo") Then
                         If es_comun Then
                             ' When es_comun is True, ds_comunes must hold at least two tables,
-                            ' since Tables(1) throws otherwise. Cell 16 is set to 0 either way.
+                            ' since Tables(1) throws otherwise. INS_COM is set to 0 either way.
                             If ds_comunes.Tables(1) IsNot Nothing AndAlso ds_comunes.Tables(1).Rows.Count > 0 Then
-                                dgv.Rows(i).Cells(16).Value = 0
+                                dgv.Rows(i).Cells(POS_DATAGRID.INS_COM).Value = 0
                             Else
-                                dgv.Rows(i).Cells(16).Value = 0
+                                dgv.Rows(i).Cells(POS_DATAGRID.INS_COM).Value = 0
                             End If
-                            dgv.Rows(i).Cells(13).Value = DT_inscritos.Rows(j)("inscritos")
+                            dgv.Rows(i).Cells(POS_DATAGRID.INS).Value = DT_inscritos.Rows(j)("inscritos")
                         Else
-                            dgv.Rows(i).Cells(13).Value = DT_inscritos.Rows(j)("inscritos")
+                            dgv.Rows(i).Cells(POS_DATAGRID.INS).Value = DT_inscritos.Rows(j)("inscritos")
                         End If
                         Actualiza_Color_Saturado_y_Formato_Horario(i, dgv, es_comun)
                         clave_grupo_saturado = True
@@ -365,14 +365,14 @@ Partial Public Class FMateriaInscribirxMaterias
         ElseIf Not hubo_error Then
             For i As Integer = 0 To dgv.Rows.Count - 1
                 If es_comun Then
-                    dgv.Rows(i).Cells(13).Value = 0
+                    dgv.Rows(i).Cells(POS_DATAGRID.INS).Value = 0
                 Else
-                    dgv.Rows(i).Cells(13).Value = 0
+                    dgv.Rows(i).Cells(POS_DATAGRID.INS).Value = 0
                 End If
-                cve_gpomat = dgv.Rows(i).Cells(8).Value
+                cve_gpomat = dgv.Rows(i).Cells(POS_DATAGRID.HOR).Value
                 cve_gpomat = cve_gpomat.Replace(".", ":")
-                dgv.Rows(i).Cells(8).Value = cve_gpomat
-                If dgv.Rows(i).Cells(12).Value = "0" Then
+                dgv.Rows(i).Cells(POS_DATAGRID.HOR).Value = cve_gpomat
+                If dgv.Rows(i).Cells(POS_DATAGRID.CAP).Value = "0" Then
                     Actualiza_Color_Saturado_y_Formato_Horario(i, dgv, es_comun)
                 End If
 
@@ -402,26 +402,26 @@ Partial Public Class FMateriaInscribirxMaterias
                     For i As Short = 0 To DT_inscripciones.Rows.Count - 1
                         dias = DT_inscripciones.Rows(i)("dias")
                         For j As Short = 0 To dgv.Rows.Count - 1
-                            If Existe_Dias(dias, dgv.Rows(j).Cells(7).Value) Then
+                            If Existe_Dias(dias, dgv.Rows(j).Cells(POS_DATAGRID.DIAS).Value) Then
                                 'Si Existe las dias revisamos si tienen empalme
                                 horas_empalmadas = Existe_Horario_Empalmado(DT_inscripciones.Rows(i), dgv.Rows(j))
                                 If horas_empalmadas <> HORA.ESTA_FUERA_HORAS AndAlso horas_empalmadas <> HORA.ESTA_ANTES_HORA_INICIAL AndAlso horas_empalmadas <> HORA.ESTA_DESPUES_HORA_FINAL Then
                                     'Esta EMPALMADA
                                     If dgv.Rows(j).DefaultCellStyle.BackColor <> color_empalmado AndAlso dgv.Rows(j).DefaultCellStyle.BackColor <> color_saturado Then
-                                        dgv.Rows(j).Cells(20).Value = Regresa_NombreMateria(DT_inscripciones.Rows(i).Item(0), DT_Materias)
+                                        dgv.Rows(j).Cells(POS_DATAGRID.EMPALMA).Value = Regresa_NombreMateria(DT_inscripciones.Rows(i).Item(0), DT_Materias)
                                         dgv.Rows(j).DefaultCellStyle.BackColor = color_empalmado
-                                        dgv.Rows(j).Cells(0).Style.BackColor = color_empalmado
+                                        dgv.Rows(j).Cells(POS_DATAGRID.MARCAR).Style.BackColor = color_empalmado
                                         dgv.Rows(j).Selected = False
                                         dgv.Rows(j).ReadOnly = True
-                                        ' Every still-editable row with the same cell 3 key is
+                                        ' Every still-editable row with the same CVE_GPO_MOSTRAR key is
                                         ' locked too, so a group spread over several rows is
                                         ' blocked as a whole.
                                         For k As Short = 0 To dgv.Rows.Count - 1
-                                            If CStr(dgv.Rows(k).Cells(3).Value) = CStr(dgv.Rows(j).Cells(3).Value) Then
+                                            If CStr(dgv.Rows(k).Cells(POS_DATAGRID.CVE_GPO_MOSTRAR).Value) = CStr(dgv.Rows(j).Cells(POS_DATAGRID.CVE_GPO_MOSTRAR).Value) Then
                                                 If dgv.Rows(k).ReadOnly = False Then
-                                                    dgv.Rows(k).Cells(20).Value = Regresa_NombreMateria(DT_inscripciones.Rows(i).Item(0), DT_Materias)
+                                                    dgv.Rows(k).Cells(POS_DATAGRID.EMPALMA).Value = Regresa_NombreMateria(DT_inscripciones.Rows(i).Item(0), DT_Materias)
                                                     dgv.Rows(k).DefaultCellStyle.BackColor = color_empalmado
-                                                    dgv.Rows(k).Cells(0).Style.BackColor = color_empalmado
+                                                    dgv.Rows(k).Cells(POS_DATAGRID.MARCAR).Style.BackColor = color_empalmado
                                                     dgv.Rows(k).Selected = False
                                                     dgv.Rows(k).ReadOnly = True
                                                 End If
@@ -513,18 +513,18 @@ Partial Public Class FMateriaInscribirxMaterias
 #Region " PROCEDIMIENTO que marca o desmarca los renglones con la CLAVE que enviamos en los 2 data grid "
 
     ''' <summary>
-    ''' Applies the colour to every row whose cell 3 equals the key, read-only or not. The check
+    ''' Applies the colour to every row whose CVE_GPO_MOSTRAR equals the key, read-only or not. The check
     ''' value becomes 1 only for color_marcado, and 0 for any other colour.
     ''' </summary>
     Private Sub MarcaDesmarca_RenglonesxClave(ByVal clave_materia_clave_grupo As String, ByVal color As Drawing.Color, ByRef dgv As DataGridView)
         For i As Integer = 0 To dgv.Rows.Count - 1
-            If dgv.Rows(i).Cells(3).Value = clave_materia_clave_grupo Then
+            If dgv.Rows(i).Cells(POS_DATAGRID.CVE_GPO_MOSTRAR).Value = clave_materia_clave_grupo Then
                 dgv.Rows(i).DefaultCellStyle.BackColor = color
-                dgv.Rows(i).Cells(0).Style.BackColor = color
+                dgv.Rows(i).Cells(POS_DATAGRID.MARCAR).Style.BackColor = color
                 If color = color_marcado Then
-                    dgv.Rows(i).Cells(0).Value = 1
+                    dgv.Rows(i).Cells(POS_DATAGRID.MARCAR).Value = 1
                 Else
-                    dgv.Rows(i).Cells(0).Value = 0
+                    dgv.Rows(i).Cells(POS_DATAGRID.MARCAR).Value = 0
                 End If
                 dgv.Rows(i).Selected = False
                 dgv.ClearSelection()
@@ -536,16 +536,16 @@ Partial Public Class FMateriaInscribirxMaterias
 
 #Region " PROCEDIMIENTO  DESMARCA todos los renglones que estan diferentes de la clave "
     ''' <summary>
-    ''' Resets to unmarked every row whose cell 3 differs from the trimmed key, except grey and red
+    ''' Resets to unmarked every row whose CVE_GPO_MOSTRAR differs from the trimmed key, except grey and red
     ''' rows, which keep their state. Only the key is trimmed, not the cell text.
     ''' </summary>
     Private Sub Desmarca_Renglones_diferente_clave(ByVal clave_materia_clave_grupo As String, ByRef dgv As DataGridView)
 
         For i As Integer = 0 To dgv.Rows.Count - 1
-            If dgv(0, i).Style.BackColor <> color_saturado AndAlso dgv(0, i).Style.BackColor <> color_empalmado AndAlso CStr(dgv.Rows(i).Cells(3).Value) <> clave_materia_clave_grupo.Trim Then
+            If dgv(POS_DATAGRID.MARCAR, i).Style.BackColor <> color_saturado AndAlso dgv(POS_DATAGRID.MARCAR, i).Style.BackColor <> color_empalmado AndAlso CStr(dgv.Rows(i).Cells(POS_DATAGRID.CVE_GPO_MOSTRAR).Value) <> clave_materia_clave_grupo.Trim Then
                 dgv.Rows(i).DefaultCellStyle.BackColor = MCompartido.color_desmarcado
-                dgv.Rows(i).Cells(0).Style.BackColor = MCompartido.color_desmarcado
-                dgv.Rows(i).Cells(0).Value = 0
+                dgv.Rows(i).Cells(POS_DATAGRID.MARCAR).Style.BackColor = MCompartido.color_desmarcado
+                dgv.Rows(i).Cells(POS_DATAGRID.MARCAR).Value = 0
                 dgv.Rows(i).Selected = False
                 dgv.ClearSelection()
             End If
@@ -556,7 +556,7 @@ Partial Public Class FMateriaInscribirxMaterias
 
 
     ''' <summary>
-    ''' Locks the count cells 12 and 13 of grey rows. Any exception ends the pass with the
+    ''' Locks the count cells CAP and INS of grey rows. Any exception ends the pass with the
     ''' out-of-range message and leaves later rows untouched.
     ''' </summary>
     Private Sub Poner_SoloLectura_Saturados(ByRef dgv As DataGridView)
@@ -564,23 +564,23 @@ Partial Public Class FMateriaInscribirxMaterias
         Try
             For i As Short = 0 To dgv.Rows.Count - 1
                 'PARA PONER EL CHECK
-                If dgv(0, i).Style.BackColor = color_saturado AndAlso _
-            dgv(0, i).Style.BackColor <> color_marcado AndAlso dgv(0, i).ReadOnly = False Then dgv(0, i).ReadOnly = False
+                If dgv(POS_DATAGRID.MARCAR, i).Style.BackColor = color_saturado AndAlso _
+            dgv(POS_DATAGRID.MARCAR, i).Style.BackColor <> color_marcado AndAlso dgv(POS_DATAGRID.MARCAR, i).ReadOnly = False Then dgv(POS_DATAGRID.MARCAR, i).ReadOnly = False
                 For j As Short = 1 To dgv.Columns.Count - 1
                     If dgv(j, i).Style.BackColor = color_saturado AndAlso _
                   dgv(j, i).Style.BackColor <> color_marcado AndAlso dgv(j, i).ReadOnly = False Then CType(dgv(j, i), DataGridViewTextBoxCell).ReadOnly = False
                 Next
                 'PARA PONER EL SUBRAYADO PUNTEADO DE INSCRITOS Y CAPACIDAD
-                If dgv(12, i).Style.BackColor = color_saturado AndAlso _
-            dgv(12, i).Style.BackColor <> color_marcado Then
-                    If CType(dgv(12, i), DataGridViewTextBoxCell).ReadOnly = False Then
-                        CType(dgv(12, i), DataGridViewTextBoxCell).ReadOnly = True
+                If dgv(POS_DATAGRID.CAP, i).Style.BackColor = color_saturado AndAlso _
+            dgv(POS_DATAGRID.CAP, i).Style.BackColor <> color_marcado Then
+                    If CType(dgv(POS_DATAGRID.CAP, i), DataGridViewTextBoxCell).ReadOnly = False Then
+                        CType(dgv(POS_DATAGRID.CAP, i), DataGridViewTextBoxCell).ReadOnly = True
                     End If
                 End If
-                If dgv(13, i).Style.BackColor = color_saturado AndAlso _
-           dgv(13, i).Style.BackColor <> color_marcado Then
-                    If CType(dgv(13, i), DataGridViewTextBoxCell).ReadOnly = False Then
-                        CType(dgv(13, i), DataGridViewTextBoxCell).ReadOnly = True
+                If dgv(POS_DATAGRID.INS, i).Style.BackColor = color_saturado AndAlso _
+           dgv(POS_DATAGRID.INS, i).Style.BackColor <> color_marcado Then
+                    If CType(dgv(POS_DATAGRID.INS, i), DataGridViewTextBoxCell).ReadOnly = False Then
+                        CType(dgv(POS_DATAGRID.INS, i), DataGridViewTextBoxCell).ReadOnly = True
                     End If
                 End If
 
@@ -601,39 +601,39 @@ Partial Public Class FMateriaInscribirxMaterias
             For i As Short = 0 To dgv.Rows.Count - 1
                 'PARA PONER EL CHECK
                 '**************************************************
-                If ((dgv(0, i).Style.BackColor <> color_saturado AndAlso _
-                     dgv(0, i).Style.BackColor <> color_empalmado AndAlso _
-             dgv(0, i).ReadOnly = True)) Then dgv(0, i).ReadOnly = False
+                If ((dgv(POS_DATAGRID.MARCAR, i).Style.BackColor <> color_saturado AndAlso _
+                     dgv(POS_DATAGRID.MARCAR, i).Style.BackColor <> color_empalmado AndAlso _
+             dgv(POS_DATAGRID.MARCAR, i).ReadOnly = True)) Then dgv(POS_DATAGRID.MARCAR, i).ReadOnly = False
 
 
                 'PARA PONER EL SUBRAYADO PUNTEADO DE INSCRITOS Y CAPACIDAD
-                If ((dgv(12, i).Style.BackColor <> color_marcado AndAlso _
-             dgv(12, i).ReadOnly = False)) Then _
-             CType(dgv(12, i), DataGridViewTextBoxCell).ReadOnly = True
+                If ((dgv(POS_DATAGRID.CAP, i).Style.BackColor <> color_marcado AndAlso _
+             dgv(POS_DATAGRID.CAP, i).ReadOnly = False)) Then _
+             CType(dgv(POS_DATAGRID.CAP, i), DataGridViewTextBoxCell).ReadOnly = True
 
-                If ((dgv(13, i).Style.BackColor <> color_marcado AndAlso dgv(13, i).ReadOnly = False)) Then _
-         CType(dgv(13, i), DataGridViewTextBoxCell).ReadOnly = True
+                If ((dgv(POS_DATAGRID.INS, i).Style.BackColor <> color_marcado AndAlso dgv(POS_DATAGRID.INS, i).ReadOnly = False)) Then _
+         CType(dgv(POS_DATAGRID.INS, i), DataGridViewTextBoxCell).ReadOnly = True
 
                 '*********************************************
                 'PARA PONER EL SUBRAYADO PUNTEADO DE CLAVE MATERIA
-                If ((dgv(3, i).Style.BackColor <> color_marcado AndAlso dgv(3, i).ReadOnly = False)) Then _
-         CType(dgv(3, i), DataGridViewTextBoxCell).ReadOnly = True
+                If ((dgv(POS_DATAGRID.CVE_GPO_MOSTRAR, i).Style.BackColor <> color_marcado AndAlso dgv(POS_DATAGRID.CVE_GPO_MOSTRAR, i).ReadOnly = False)) Then _
+         CType(dgv(POS_DATAGRID.CVE_GPO_MOSTRAR, i), DataGridViewTextBoxCell).ReadOnly = True
 
                 'PARA PONER EL SUBRAYADO PUNTEADO DE PROFESOR
-                If ((dgv(6, i).Style.BackColor <> color_marcado AndAlso dgv(6, i).ReadOnly = False)) Then _
-         CType(dgv(6, i), DataGridViewTextBoxCell).ReadOnly = True
+                If ((dgv(POS_DATAGRID.PROF, i).Style.BackColor <> color_marcado AndAlso dgv(POS_DATAGRID.PROF, i).ReadOnly = False)) Then _
+         CType(dgv(POS_DATAGRID.PROF, i), DataGridViewTextBoxCell).ReadOnly = True
 
                 'PARA PONER EL SUBRAYADO PUNTEADO DE DIAS
-                If ((dgv(7, i).Style.BackColor <> color_marcado AndAlso dgv(7, i).ReadOnly = False)) Then _
-         CType(dgv(7, i), DataGridViewTextBoxCell).ReadOnly = True
+                If ((dgv(POS_DATAGRID.DIAS, i).Style.BackColor <> color_marcado AndAlso dgv(POS_DATAGRID.DIAS, i).ReadOnly = False)) Then _
+         CType(dgv(POS_DATAGRID.DIAS, i), DataGridViewTextBoxCell).ReadOnly = True
 
                 'PARA PONER EL SUBRAYADO PUNTEADO DE HORARIOS
-                If ((dgv(8, i).Style.BackColor <> color_marcado AndAlso dgv(8, i).ReadOnly = False)) Then _
-         CType(dgv(8, i), DataGridViewTextBoxCell).ReadOnly = True
+                If ((dgv(POS_DATAGRID.HOR, i).Style.BackColor <> color_marcado AndAlso dgv(POS_DATAGRID.HOR, i).ReadOnly = False)) Then _
+         CType(dgv(POS_DATAGRID.HOR, i), DataGridViewTextBoxCell).ReadOnly = True
 
                 'PARA PONER EL SUBRAYADO PUNTEADO DE SALON
-                If ((dgv(11, i).Style.BackColor <> color_marcado AndAlso dgv(11, i).ReadOnly = False)) Then _
-         CType(dgv(11, i), DataGridViewTextBoxCell).ReadOnly = True
+                If ((dgv(POS_DATAGRID.SALON, i).Style.BackColor <> color_marcado AndAlso dgv(POS_DATAGRID.SALON, i).ReadOnly = False)) Then _
+         CType(dgv(POS_DATAGRID.SALON, i), DataGridViewTextBoxCell).ReadOnly = True
 
 
             Next
@@ -658,34 +658,34 @@ Partial Public Class FMateriaInscribirxMaterias
     End Sub
 #Region " MODIFICA EL FORMATO DE LA HORA "
     ''' <summary>
-    ''' Marks row i full when inscritos (cell 13) reaches capacidad (cell 12) or capacity is 0. Full
+    ''' Marks row i full when inscritos (INS) reaches capacidad (CAP) or capacity is 0. Full
     ''' means grey, unchecked, unselected and read-only, and DBNull in either cell counts as 0.
     ''' Example: 30 of 30 or 31 of 30 is full, 29 of 30 is not, and 0 of 0 is full. It also turns
-    ''' "." into ":" in horario, e.g. "7.00-9.00" into "7:00-9:00", so cell 8 must hold non-null
+    ''' "." into ":" in horario, e.g. "7.00-9.00" into "7:00-9:00", so HOR must hold non-null
     ''' text.
     ''' </summary>
     Private Sub Actualiza_Color_Saturado_y_Formato_Horario(ByVal i As Integer, ByRef dgv As DataGridView, ByVal es_comun As Boolean)
         Dim cve_gpomat As String = ""
-        cve_gpomat = dgv.Rows(i).Cells(8).Value
+        cve_gpomat = dgv.Rows(i).Cells(POS_DATAGRID.HOR).Value
         cve_gpomat = cve_gpomat.Replace(".", ":")
-        dgv.Rows(i).Cells(8).Value = cve_gpomat
+        dgv.Rows(i).Cells(POS_DATAGRID.HOR).Value = cve_gpomat
         Dim INS As Short = 0
         Dim CAP As Short = 0
         If es_comun Then
-            If Not dgv.Rows(i).Cells(13).Value Is System.DBNull.Value Then INS = dgv.Rows(i).Cells(13).Value
-            If Not dgv.Rows(i).Cells(12).Value Is System.DBNull.Value Then CAP = dgv.Rows(i).Cells(12).Value
+            If Not dgv.Rows(i).Cells(POS_DATAGRID.INS).Value Is System.DBNull.Value Then INS = dgv.Rows(i).Cells(POS_DATAGRID.INS).Value
+            If Not dgv.Rows(i).Cells(POS_DATAGRID.CAP).Value Is System.DBNull.Value Then CAP = dgv.Rows(i).Cells(POS_DATAGRID.CAP).Value
         Else
-            If Not dgv.Rows(i).Cells(13).Value Is System.DBNull.Value Then INS = dgv.Rows(i).Cells(13).Value
-            If Not dgv.Rows(i).Cells(12).Value Is System.DBNull.Value Then CAP = dgv.Rows(i).Cells(12).Value
+            If Not dgv.Rows(i).Cells(POS_DATAGRID.INS).Value Is System.DBNull.Value Then INS = dgv.Rows(i).Cells(POS_DATAGRID.INS).Value
+            If Not dgv.Rows(i).Cells(POS_DATAGRID.CAP).Value Is System.DBNull.Value Then CAP = dgv.Rows(i).Cells(POS_DATAGRID.CAP).Value
         End If
 
         If INS >= CAP OrElse CAP = 0 Then
-            dgv.Rows(i).Cells(13).Style.BackColor = color_saturado
-            dgv.Rows(i).Cells(16).Style.BackColor = color_saturado
-            dgv.Rows(i).Cells(0).Style.BackColor = color_saturado
+            dgv.Rows(i).Cells(POS_DATAGRID.INS).Style.BackColor = color_saturado
+            dgv.Rows(i).Cells(POS_DATAGRID.INS_COM).Style.BackColor = color_saturado
+            dgv.Rows(i).Cells(POS_DATAGRID.MARCAR).Style.BackColor = color_saturado
             dgv.Rows(i).DefaultCellStyle.BackColor = color_saturado
-            If dgv.Rows(i).Cells(0).Value = 1 Then
-                dgv.Rows(i).Cells(0).Value = 0
+            If dgv.Rows(i).Cells(POS_DATAGRID.MARCAR).Value = 1 Then
+                dgv.Rows(i).Cells(POS_DATAGRID.MARCAR).Value = 0
             End If
 
             dgv.Rows(i).Selected = False
@@ -693,8 +693,8 @@ Partial Public Class FMateriaInscribirxMaterias
         End If
         ' Independently of fullness, a row whose check cell is neither orange nor color_desmarcado
         ' is locked as well.
-        If Not dgv.Rows(i).Cells(0).Style.BackColor = color_marcado AndAlso _
-                Not dgv.Rows(i).Cells(0).Style.BackColor = MCompartido.color_desmarcado Then
+        If Not dgv.Rows(i).Cells(POS_DATAGRID.MARCAR).Style.BackColor = color_marcado AndAlso _
+                Not dgv.Rows(i).Cells(POS_DATAGRID.MARCAR).Style.BackColor = MCompartido.color_desmarcado Then
             dgv.Rows(i).ReadOnly = True
         End If
     End Sub
@@ -921,44 +921,43 @@ Partial Public Class FMateriaInscribirxMaterias
         ' Ignores clicks until a grid has finished loading.
         If Not bandera_iniciar_validaciones Then Exit Sub
         Dim dgrow As DataGridViewRow = If(e.RowIndex = -1, Nothing, CType(sender, DataGridView).Rows(e.RowIndex))
-        If Not e.RowIndex = -1 AndAlso e.ColumnIndex = 0 Then
+        If Not e.RowIndex = -1 AndAlso e.ColumnIndex = POS_DATAGRID.MARCAR Then
             ' After CommitEdit, a checked cell holds 1. Checking marks the clicked group orange
             ' and unmarks the other editable groups. It then copies the row into the grid-1 fields
-            ' by cell position: 2 group, 5 rpe, 7 days, 9 and 10 times, 12 capacity, 14 career, 19
-            ' package, 21 to 23 dates and modular. Adding a column shifts all of these.
+            ' by their POS_DATAGRID position.
             If dgrow.Cells(e.ColumnIndex).ReadOnly = False AndAlso dgrow.Cells(e.ColumnIndex).Value = 1 Then
                 For i As Short = 0 To 1
                     'PASARLO AL RENGLON COMPLETO
                     dgrow.DefaultCellStyle.BackColor = color_marcado
-                    dgrow.Cells(0).Style.BackColor = color_marcado
+                    dgrow.Cells(POS_DATAGRID.MARCAR).Style.BackColor = color_marcado
                     dgrow.Selected = False
                     CType(sender, DataGridView).ClearSelection()
                     'DESMARCAMOS LOS QUE SEAN DISTINTOS'        
-                    Desmarca_Renglones_diferente_clave(dgrow.Cells(3).Value, CType(sender, DataGridView))
+                    Desmarca_Renglones_diferente_clave(dgrow.Cells(POS_DATAGRID.CVE_GPO_MOSTRAR).Value, CType(sender, DataGridView))
                     'Marcamos la mateira que se hizo click
-                    MarcaDesmarca_RenglonesxClave(dgrow.Cells(3).Value, color_marcado, CType(sender, DataGridView))
+                    MarcaDesmarca_RenglonesxClave(dgrow.Cells(POS_DATAGRID.CVE_GPO_MOSTRAR).Value, color_marcado, CType(sender, DataGridView))
                 Next
 
                 '################
-                Me.hora_inicio_inscribir1 = dgrow.Cells(9).Value
-                Me.hora_final_inscribir1 = dgrow.Cells(10).Value
-                Me.dias_inscribir1 = dgrow.Cells(7).Value
-                Me.clave_grupo1 = dgrow.Cells(2).Value
+                Me.hora_inicio_inscribir1 = dgrow.Cells(POS_DATAGRID.HINI).Value
+                Me.hora_final_inscribir1 = dgrow.Cells(POS_DATAGRID.HFIN).Value
+                Me.dias_inscribir1 = dgrow.Cells(POS_DATAGRID.DIAS).Value
+                Me.clave_grupo1 = dgrow.Cells(POS_DATAGRID.CVE_GPO).Value
                 If es_comun Then
-                    Me.cupo1 = CInt(dgrow.Cells(12).Value)
+                    Me.cupo1 = CInt(dgrow.Cells(POS_DATAGRID.CAP).Value)
                 Else
-                    Me.cupo1 = CInt(dgrow.Cells(12).Value)
+                    Me.cupo1 = CInt(dgrow.Cells(POS_DATAGRID.CAP).Value)
                 End If
-                Me.clave_carrera_materia_inscrita1 = dgrow.Cells(14).Value
-                Me.rpe_profesor1 = dgrow.Cells(5).Value
+                Me.clave_carrera_materia_inscrita1 = dgrow.Cells(POS_DATAGRID.CVE_CAR).Value
+                Me.rpe_profesor1 = dgrow.Cells(POS_DATAGRID.RPE).Value
                 ' clave_paquete is shared by both grids, so the last grid clicked sets it.
-                clave_paquete = dgrow.Cells(19).Value
+                clave_paquete = dgrow.Cells(POS_DATAGRID.CVE_PAQUETE).Value
                 'Guardamos la informacion para la insercion en la BD de los tiempos de cada materia al momento de 
                 '       inscibirlas
-                vigencia_i1 = dgrow.Cells(21).Value
-                vigencia_f1 = dgrow.Cells(22).Value
-                ' Cell 23 must read as "True", "False" or a number for CBool.
-                modular1 = CBool(CStr(dgrow.Cells(23).Value))
+                vigencia_i1 = dgrow.Cells(POS_DATAGRID.VIGENCIA_I).Value
+                vigencia_f1 = dgrow.Cells(POS_DATAGRID.VIGENCIA_F).Value
+                ' MODULAR must read as "True", "False" or a number for CBool.
+                modular1 = CBool(CStr(dgrow.Cells(POS_DATAGRID.MODULAR).Value))
             Else
 
                 ' Unchecking an editable row clears the grid-1 selection. "" in clave_grupo1 and
@@ -974,12 +973,12 @@ Partial Public Class FMateriaInscribirxMaterias
                     clave_paquete = ""
                     For i As Short = 0 To 1
                         dgrow.DefaultCellStyle.BackColor = MCompartido.color_desmarcado
-                        dgrow.Cells(0).Style.BackColor = MCompartido.color_desmarcado
-                        dgrow.Cells(0).Value = Nothing
+                        dgrow.Cells(POS_DATAGRID.MARCAR).Style.BackColor = MCompartido.color_desmarcado
+                        dgrow.Cells(POS_DATAGRID.MARCAR).Value = Nothing
                         dgrow.Selected = False
                         CType(sender, DataGridView).ClearSelection()
                         'PASARLO AL DESMARCADO 
-                        MarcaDesmarca_RenglonesxClave(dgrow.Cells(3).Value, MCompartido.color_desmarcado, CType(sender, DataGridView))
+                        MarcaDesmarca_RenglonesxClave(dgrow.Cells(POS_DATAGRID.CVE_GPO_MOSTRAR).Value, MCompartido.color_desmarcado, CType(sender, DataGridView))
                     Next
                 Else
                     ' A locked check cell only loses its highlight.
@@ -998,38 +997,38 @@ Partial Public Class FMateriaInscribirxMaterias
     Private Sub dgv_confirmar2_CellContentClick(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles dgv_confirmar2.CellContentClick
         If Not bandera_iniciar_validaciones Then Exit Sub
         Dim dgrow As DataGridViewRow = If(e.RowIndex = -1, Nothing, CType(sender, DataGridView).Rows(e.RowIndex))
-        If Not e.RowIndex = -1 AndAlso e.ColumnIndex = 0 Then
+        If Not e.RowIndex = -1 AndAlso e.ColumnIndex = POS_DATAGRID.MARCAR Then
             If dgrow.Cells(e.ColumnIndex).ReadOnly = False AndAlso dgrow.Cells(e.ColumnIndex).Value = 1 Then
                 For i As Short = 0 To 1
                     'PASARLO AL RENGLON COMPLETO
                     dgrow.DefaultCellStyle.BackColor = color_marcado
-                    dgrow.Cells(0).Style.BackColor = color_marcado
+                    dgrow.Cells(POS_DATAGRID.MARCAR).Style.BackColor = color_marcado
                     dgrow.Selected = False
                     CType(sender, DataGridView).ClearSelection()
                     'DESMARCAMOS LOS QUE SEAN DISTINTOS'        
-                    Desmarca_Renglones_diferente_clave(dgrow.Cells(3).Value, CType(sender, DataGridView))
+                    Desmarca_Renglones_diferente_clave(dgrow.Cells(POS_DATAGRID.CVE_GPO_MOSTRAR).Value, CType(sender, DataGridView))
                     'Marcamos la mateira que se hizo click
-                    MarcaDesmarca_RenglonesxClave(dgrow.Cells(3).Value, color_marcado, CType(sender, DataGridView))
+                    MarcaDesmarca_RenglonesxClave(dgrow.Cells(POS_DATAGRID.CVE_GPO_MOSTRAR).Value, color_marcado, CType(sender, DataGridView))
                 Next
 
                 '################
-                Me.hora_inicio_inscribir2 = dgrow.Cells(9).Value
-                Me.hora_final_inscribir2 = dgrow.Cells(10).Value
-                Me.dias_inscribir2 = dgrow.Cells(7).Value
-                Me.clave_grupo2 = dgrow.Cells(2).Value
+                Me.hora_inicio_inscribir2 = dgrow.Cells(POS_DATAGRID.HINI).Value
+                Me.hora_final_inscribir2 = dgrow.Cells(POS_DATAGRID.HFIN).Value
+                Me.dias_inscribir2 = dgrow.Cells(POS_DATAGRID.DIAS).Value
+                Me.clave_grupo2 = dgrow.Cells(POS_DATAGRID.CVE_GPO).Value
                 'vigencias y modular
-                vigencia_i2 = dgrow.Cells(21).Value
-                vigencia_f2 = dgrow.Cells(22).Value
-                modular2 = CBool(CStr(dgrow.Cells(23).Value))
+                vigencia_i2 = dgrow.Cells(POS_DATAGRID.VIGENCIA_I).Value
+                vigencia_f2 = dgrow.Cells(POS_DATAGRID.VIGENCIA_F).Value
+                modular2 = CBool(CStr(dgrow.Cells(POS_DATAGRID.MODULAR).Value))
 
                 If es_comun Then
-                    Me.cupo2 = CInt(dgrow.Cells(12).Value)
+                    Me.cupo2 = CInt(dgrow.Cells(POS_DATAGRID.CAP).Value)
                 Else
-                    Me.cupo2 = CInt(dgrow.Cells(12).Value)
+                    Me.cupo2 = CInt(dgrow.Cells(POS_DATAGRID.CAP).Value)
                 End If
-                Me.clave_carrera_materia_inscrita2 = dgrow.Cells(14).Value
-                Me.rpe_profesor2 = dgrow.Cells(5).Value
-                clave_paquete = dgrow.Cells(19).Value
+                Me.clave_carrera_materia_inscrita2 = dgrow.Cells(POS_DATAGRID.CVE_CAR).Value
+                Me.rpe_profesor2 = dgrow.Cells(POS_DATAGRID.RPE).Value
+                clave_paquete = dgrow.Cells(POS_DATAGRID.CVE_PAQUETE).Value
 
             Else
 
@@ -1044,12 +1043,12 @@ Partial Public Class FMateriaInscribirxMaterias
                     clave_paquete = ""
                     For i As Short = 0 To 1
                         dgrow.DefaultCellStyle.BackColor = MCompartido.color_desmarcado
-                        dgrow.Cells(0).Style.BackColor = MCompartido.color_desmarcado
-                        dgrow.Cells(0).Value = Nothing
+                        dgrow.Cells(POS_DATAGRID.MARCAR).Style.BackColor = MCompartido.color_desmarcado
+                        dgrow.Cells(POS_DATAGRID.MARCAR).Value = Nothing
                         dgrow.Selected = False
                         CType(sender, DataGridView).ClearSelection()
                         'PASARLO AL DESMARCADO 
-                        MarcaDesmarca_RenglonesxClave(dgrow.Cells(3).Value, MCompartido.color_desmarcado, CType(sender, DataGridView))
+                        MarcaDesmarca_RenglonesxClave(dgrow.Cells(POS_DATAGRID.CVE_GPO_MOSTRAR).Value, MCompartido.color_desmarcado, CType(sender, DataGridView))
                     Next
 
                 Else
