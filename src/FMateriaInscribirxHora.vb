@@ -390,7 +390,7 @@ Public Class FMateriaInscribirxHora
                 clave_grupo = ""
                 cupo = 0
                 clave_carrera_materia_inscrita = ""
-                tipo_modalidad = 0
+                tipo_modalidad = TIPO_MODALIDAD_PRE.NINGUNO
                 rpe_profesor = ""
                 Dim i As Short = 0
                 Do
@@ -1100,7 +1100,7 @@ Public Class FMateriaInscribirxHora
     ''' <summary>
     ''' list_mat_preinscritas must not be Nothing. That holds whenever a grid row exists, since rows
     ''' are built only from that list. An entry matches by its plan key, or by its own key when the
-    ''' subject is in the revalidation list. Returns 0 when nothing matches.
+    ''' subject is in the revalidation list. Returns NINGUNO when nothing matches.
     ''' </summary>
     Private Function Regresa_TipoModalidad_PreInscrita(ByVal clave_materia As String) As ForAll.TIPO_MODALIDAD_PRE
         For index As Integer = 0 To list_mat_preinscritas.Count - 1
@@ -1108,7 +1108,7 @@ Public Class FMateriaInscribirxHora
                 Return CType(list_mat_preinscritas(index), ForAll.MAT_PRE_INSCRITAA).ModalidadPreinscripcion
             End If
         Next
-        Return 0
+        Return TIPO_MODALIDAD_PRE.NINGUNO
     End Function
 
     ''' <summary>
@@ -1434,7 +1434,7 @@ Public Class FMateriaInscribirxHora
             If Not Me.DT_cupos Is Nothing AndAlso Me.DT_cupos.Rows.Count > 0 Then
                 For index As Short = 0 To Me.DT_cupos.Rows.Count - 1
                     If nivel = Me.DT_cupos.Rows(index)("nivel_materia") Then
-                        If Me.DT_cupos.Rows(index)("cupo_total_activo") = 0 Then
+                        If Me.DT_cupos.Rows(index)("cupo_total_activo") = CUPOS.INTERMEDIO Then
                             Return CUPOS.INTERMEDIO
                         Else
                             Return CUPOS.TOTAL

@@ -105,7 +105,7 @@ Partial Public Class FMateriaInscribirxMateria
     ''' </summary>
     Private Sub MostrarBotonesEnPantalla()
 
-        If Me.inscripcionesAutorizaciones = 0 Then
+        If Me.inscripcionesAutorizaciones = ForAll.INSCRIPCIONES_AUTORIZACIONES.NINGUNA Then
             Label7.Text = "Marcar la Materia  y Presionar el botón Inscribir."
             Me.SplitContainer1.Panel1Collapsed = False
             Me.SplitContainer1.Panel2Collapsed = True
@@ -214,7 +214,7 @@ Partial Public Class FMateriaInscribirxMateria
                         End If
                         ' A cupo_total_activo of 0 selects intermediate capacity.
                         ' CalculaCapacidadGrupo applies it only to subjects found in DT_talleres.
-                        If dataset_con_datos.Tables(3) IsNot Nothing AndAlso dataset_con_datos.Tables(3).Rows.Count > 0 AndAlso dataset_con_datos.Tables(3).Rows(0).Item("cupo_total_activo") = 0 Then
+                        If dataset_con_datos.Tables(3) IsNot Nothing AndAlso dataset_con_datos.Tables(3).Rows.Count > 0 AndAlso dataset_con_datos.Tables(3).Rows(0).Item("cupo_total_activo") = CUPOS.INTERMEDIO Then
                             Me.obj_cupos = CUPOS.INTERMEDIO 'cupo intermedio
                         Else
                             Me.obj_cupos = CUPOS.TOTAL 'cupo total
@@ -504,7 +504,7 @@ ACTUALIZAR_ERRORES:
     Private Function EsSeleccionSaturada(ByVal colorRenglon As Color, ByVal solicitudes As Short)
         If colorRenglon = Me.colorSaturado Then
             Dim messageSaturada As String
-            If Me.inscripcionesAutorizaciones = 0 Then
+            If Me.inscripcionesAutorizaciones = ForAll.INSCRIPCIONES_AUTORIZACIONES.NINGUNA Then
                 messageSaturada = "Grupo Saturado..." & vbCrLf & "Tenga en cuenta, que para el aumento de capacidad en un grupo," & vbCrLf & "será necesaria la AUTORIZACIÓN posterior, de SECRETARÍA y/o DIRECCIÓN"
             Else
                 messageSaturada = "Actualmente, existe una lista de solicitantes para este grupo que,si son aprobados, podrían llenar su capacidad, lo que resultaría en que el grupo quede SATURADO." & vbCrLf & vbCrLf & "La LISTA DE SOLICITANTES actualmente es de: " & solicitudes & " alumnos"
@@ -656,10 +656,10 @@ ACTUALIZAR_ERRORES:
         DarFormatoColumna(Me.DGVConfirmar.Columns(POS_DATAGRID.INS_COM), False, 0)
 
         'cupo se infla
-        DarFormatoColumna(Me.DGVConfirmar.Columns(POS_DATAGRID.SOLICITUDES), If(Me.inscripcionesAutorizaciones = 0, False, True), 1, "Solicitudes")
+        DarFormatoColumna(Me.DGVConfirmar.Columns(POS_DATAGRID.SOLICITUDES), Me.inscripcionesAutorizaciones <> ForAll.INSCRIPCIONES_AUTORIZACIONES.NINGUNA, 1, "Solicitudes")
 
         'cupo se infla
-        DarFormatoColumna(Me.DGVConfirmar.Columns(POS_DATAGRID.SOBRECUPO), If(Me.inscripcionesAutorizaciones = 0, False, True), 1, "Sobrecupo")
+        DarFormatoColumna(Me.DGVConfirmar.Columns(POS_DATAGRID.SOBRECUPO), Me.inscripcionesAutorizaciones <> ForAll.INSCRIPCIONES_AUTORIZACIONES.NINGUNA, 1, "Sobrecupo")
 
         DarFormatoColumna(Me.DGVConfirmar.Columns(POS_DATAGRID.CVE_PAQUETE), False, 0)
 
@@ -1305,8 +1305,8 @@ ACTUALIZAR_ERRORES:
     Dim list_materias As ArrayList
     Dim DT_Ingles As DataTable
     Dim OBJ_COMPARTIDA As New ForAll
-    Dim idTipoProceso As ForAll.PROCESO_CALENDARIO = 0
-    Dim idLogTramite As ForAll.LOGTRAMITE = 0
+    Dim idTipoProceso As ForAll.PROCESO_CALENDARIO = ForAll.PROCESO_CALENDARIO.NINGUNO
+    Dim idLogTramite As ForAll.LOGTRAMITE = ForAll.LOGTRAMITE.NINGUNO
     Dim objIdioma As IDIOMA = IDIOMA.NO_SE
 #End Region
 

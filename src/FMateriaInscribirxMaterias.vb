@@ -140,7 +140,7 @@ Partial Public Class FMateriaInscribirxMaterias
     ''' button stays visible and nothing is recorded.
     ''' </summary>
     Private Sub Validar_Lista_Espera(ByVal plan As Short, ByVal carrera As String, ByVal generacion As Short, ByRef dgv As DataGridView)
-        Dim lista_espera As Compartida.ForAll.EVITA_INSCRIBIR = 0
+        Dim lista_espera As Compartida.ForAll.EVITA_INSCRIBIR = Compartida.ForAll.EVITA_INSCRIBIR.PUEDE_INCSCRIBIR
         Dim total_saturadas As Short = 0
         Dim total_saturadas_empalmadas As Short = 0
         Dim total_empalmadas As Short = 0
@@ -157,7 +157,7 @@ Partial Public Class FMateriaInscribirxMaterias
             End If
         Next
         ' An empty grid also passes this test (0 = 0) and hides the button. If every row is
-        ' read-only but none is grey or red, lista_espera keeps its initial 0.
+        ' read-only but none is grey or red, lista_espera keeps its initial PUEDE_INCSCRIBIR.
         If total_saturadas = dgv.Rows.Count Then
             ' Visibility is set from this grid alone. When ParaCargar runs for both grids, the
             ' later call for dgv_confirmar2 decides it.
@@ -651,7 +651,7 @@ Partial Public Class FMateriaInscribirxMaterias
     ''' while a grid has focus.
     ''' </summary>
     Private Sub FMateriaInscribirxMateria_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles Me.KeyPress
-        If e.KeyChar = Chr(27) Then
+        If e.KeyChar = Chr(Keys.Escape) Then
             Me.DialogResult = Windows.Forms.DialogResult.Cancel
             Me.Close()
         End If
@@ -825,7 +825,7 @@ Partial Public Class FMateriaInscribirxMaterias
                     If profesor = "" Then
                         profesor = dt_datos_talleres.Rows(c).Item("profesor")
                     Else
-                        profesor += Chr(13) & Chr(10) & CStr(dt_datos_talleres.Rows(c).Item("profesor"))
+                        profesor += vbCrLf & CStr(dt_datos_talleres.Rows(c).Item("profesor"))
                     End If
 
                 Next
@@ -1202,9 +1202,9 @@ Partial Public Class FMateriaInscribirxMaterias
         tipo_modalidad = tipo_mod
         My.Settings.ChangeConnectionString = cadena
         sqlconexion = New SqlClient.SqlConnection(My.Settings.escolarConnectionString)
-        ' The revalidated name is kept only for tipo_mod 5 or 6. Otherwise it stays "", which
+        ' The revalidated name is kept only for the two modalities below. Otherwise it stays "", which
         ' hides lab and the second label of each grid.
-        If tipo_mod = 5 OrElse tipo_mod = 6 Then
+        If tipo_mod = Compartida.ForAll.TIPO_MODALIDAD_PRE.MATERIA_ELECTIVA_OPTATIVA OrElse tipo_mod = Compartida.ForAll.TIPO_MODALIDAD_PRE.MATERIA_NO_PROGRAMADA_CON_CLAVE Then
             Me.nombre_materia_revalidada = nombre_materia_revalidada1
         Else
             nombre_materia_revalidada = ""
