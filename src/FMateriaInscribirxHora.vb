@@ -177,7 +177,6 @@ Public Class FMateriaInscribirxHora
     ''' </summary>
     Private Sub FMateriaInscribir_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Dim hubo_error As Boolean = False
-        Dim hubo_error2 As Boolean = False
         Dim obj_ds_get_gruposxdiaxhora As DataSet
 
         b_inscribir.Enabled = True
@@ -220,7 +219,7 @@ Public Class FMateriaInscribirxHora
             Exit Sub
         End If
 
-        DT_inscripciones = OBJ_COMPARTIDA.Consulta_InscripcionesxClaveUnica_BD(clave_unica, cicloEscolar, hubo_error, "", plan, clave_carrera, generacion, My.Settings.escolarConnectionString.ToString)
+        DT_inscripciones = OBJ_COMPARTIDA.Consulta_InscripcionesxClaveUnica_BD(clave_unica, cicloEscolar, hubo_error, "", plan, clave_carrera, generacion, My.Settings.escolarConnectionString)
 
         If hubo_error Then
             MessageBoxx("Ocurrió un error al consultar su inscripción", "ERROR", MessageBoxButtons.OK, MessageBoxIcon.Error)
@@ -826,7 +825,6 @@ Public Class FMateriaInscribirxHora
                                 bandera_inscribio = True
                                 Me.Close()
                             Else
-                                Dim existe_mensaje As Boolean = False
                                 If mensaje_error <> "" Then
                                     MessageBoxx(mensaje_error, "ERROR", MessageBoxButtons.OK, MessageBoxIcon.Error)
                                 Else
@@ -843,7 +841,7 @@ Public Class FMateriaInscribirxHora
                             End If
                         Else
 
-                            Dim objNoOportunidad As Calcular_No_Oportunidad.CCalcularNoOportunidad = New Calcular_No_Oportunidad.CCalcularNoOportunidad(clave_unica, clave_materia, cicloEscolar.Ciclo, cicloEscolar.Periodo, My.Settings.escolarConnectionString.ToString, 1, clave_carrera, plan, 3)
+                            Dim objNoOportunidad As Calcular_No_Oportunidad.CCalcularNoOportunidad = New Calcular_No_Oportunidad.CCalcularNoOportunidad(clave_unica, clave_materia, cicloEscolar.Ciclo, cicloEscolar.Periodo, My.Settings.escolarConnectionString, 1, clave_carrera, plan, 3)
 
                             objNoOportunidad.Calcula_Oportunidad_Nueva("", oportunidad_insertar, 0, msgerror, generacion)
 
@@ -867,7 +865,6 @@ Public Class FMateriaInscribirxHora
                                 Me.Close()
                             Else
                                 MessageBoxx(msgerror, "ERROR", MessageBoxButtons.OK, MessageBoxIcon.Error)
-                                Dim msg As Boolean = False 'True ya mando mensaje, False No mando mensaje
                                 Dim saturadas As Boolean = Actualiza_Grupos_Saturados(dgv_confirmar, plan, clave_carrera, generacion)
                                 If Not saturadas Then
                                     MessageBoxx("Ocurrió un error al buscar las inscripciones", "ERROR", MessageBoxButtons.OK, MessageBoxIcon.Error)
@@ -995,8 +992,8 @@ Public Class FMateriaInscribirxHora
     End Function
 
     ''' <summary>
-    ''' Locks CAP and INS of gray rows, and never touches orange rows. Any exception, such as a
-    ''' cell of another type in the casts, shows "Indice Fuera de Rango" and ends the pass.
+    ''' Locks CAP and INS of gray rows, and never touches orange rows. Any exception shows
+    ''' "Indice Fuera de Rango" and ends the pass.
     ''' </summary>
     Private Sub Poner_SoloLectura_Saturados(ByRef dgv_confirmar As DataGridView)
         Try
@@ -1009,19 +1006,19 @@ Public Class FMateriaInscribirxHora
                 For index_columna As Short = 1 To Me.dgv_confirmar.Columns.Count - 1
                     If Me.dgv_confirmar.Item(index_columna, index_row).Style.BackColor = color_saturado AndAlso Me.dgv_confirmar.Item(index_columna, index_row).Style.BackColor <> color_marcado Then
                         If Not Me.dgv_confirmar.Item(index_columna, index_row).ReadOnly Then
-                            CType(Me.dgv_confirmar.Item(index_columna, index_row), DataGridViewTextBoxCell).ReadOnly = False
+                            Me.dgv_confirmar.Item(index_columna, index_row).ReadOnly = False
                         End If
                     End If
                 Next
 
                 If Me.dgv_confirmar.Item(POS_DATAGRID.CAP, index_row).Style.BackColor = color_saturado AndAlso Me.dgv_confirmar.Item(POS_DATAGRID.CAP, index_row).Style.BackColor <> color_marcado Then
-                    If Not CType(Me.dgv_confirmar.Item(POS_DATAGRID.CAP, index_row), DataGridViewTextBoxCell).ReadOnly Then
-                        CType(Me.dgv_confirmar.Item(POS_DATAGRID.CAP, index_row), DataGridViewTextBoxCell).ReadOnly = True
+                    If Not Me.dgv_confirmar.Item(POS_DATAGRID.CAP, index_row).ReadOnly Then
+                        Me.dgv_confirmar.Item(POS_DATAGRID.CAP, index_row).ReadOnly = True
                     End If
                 End If
                 If Me.dgv_confirmar.Item(POS_DATAGRID.INS, index_row).Style.BackColor = color_saturado AndAlso Me.dgv_confirmar.Item(POS_DATAGRID.INS, index_row).Style.BackColor <> color_marcado Then
-                    If Not CType(Me.dgv_confirmar.Item(POS_DATAGRID.INS, index_row), DataGridViewTextBoxCell).ReadOnly Then
-                        CType(Me.dgv_confirmar.Item(POS_DATAGRID.INS, index_row), DataGridViewTextBoxCell).ReadOnly = True
+                    If Not Me.dgv_confirmar.Item(POS_DATAGRID.INS, index_row).ReadOnly Then
+                        Me.dgv_confirmar.Item(POS_DATAGRID.INS, index_row).ReadOnly = True
                     End If
                 End If
             Next
@@ -1045,50 +1042,50 @@ Public Class FMateriaInscribirxHora
                 End If
 
                 If Me.dgv_confirmar.Item(POS_DATAGRID.CAP, index_row).Style.BackColor <> color_marcado Then
-                    If Not CType(Me.dgv_confirmar.Item(POS_DATAGRID.CAP, index_row), DataGridViewTextBoxCell).ReadOnly Then
-                        CType(Me.dgv_confirmar.Item(POS_DATAGRID.CAP, index_row), DataGridViewTextBoxCell).ReadOnly = True
+                    If Not Me.dgv_confirmar.Item(POS_DATAGRID.CAP, index_row).ReadOnly Then
+                        Me.dgv_confirmar.Item(POS_DATAGRID.CAP, index_row).ReadOnly = True
                     End If
                 End If
 
                 If Me.dgv_confirmar.Item(POS_DATAGRID.INS, index_row).Style.BackColor <> color_marcado Then
-                    If Not CType(Me.dgv_confirmar.Item(POS_DATAGRID.INS, index_row), DataGridViewTextBoxCell).ReadOnly Then
-                        CType(Me.dgv_confirmar.Item(POS_DATAGRID.INS, index_row), DataGridViewTextBoxCell).ReadOnly = True
+                    If Not Me.dgv_confirmar.Item(POS_DATAGRID.INS, index_row).ReadOnly Then
+                        Me.dgv_confirmar.Item(POS_DATAGRID.INS, index_row).ReadOnly = True
                     End If
                 End If
 
                 If Me.dgv_confirmar.Item(POS_DATAGRID.CVE_GPO_MOSTRAR, index_row).Style.BackColor <> color_marcado Then
-                    If Not CType(Me.dgv_confirmar.Item(POS_DATAGRID.CVE_GPO_MOSTRAR, index_row), DataGridViewTextBoxCell).ReadOnly Then
-                        CType(Me.dgv_confirmar.Item(POS_DATAGRID.CVE_GPO_MOSTRAR, index_row), DataGridViewTextBoxCell).ReadOnly = True
+                    If Not Me.dgv_confirmar.Item(POS_DATAGRID.CVE_GPO_MOSTRAR, index_row).ReadOnly Then
+                        Me.dgv_confirmar.Item(POS_DATAGRID.CVE_GPO_MOSTRAR, index_row).ReadOnly = True
                     End If
                 End If
 
                 If Me.dgv_confirmar.Item(POS_DATAGRID.PROF, index_row).Style.BackColor <> color_marcado Then
-                    If Not CType(Me.dgv_confirmar.Item(POS_DATAGRID.PROF, index_row), DataGridViewTextBoxCell).ReadOnly Then
-                        CType(Me.dgv_confirmar.Item(POS_DATAGRID.PROF, index_row), DataGridViewTextBoxCell).ReadOnly = True
+                    If Not Me.dgv_confirmar.Item(POS_DATAGRID.PROF, index_row).ReadOnly Then
+                        Me.dgv_confirmar.Item(POS_DATAGRID.PROF, index_row).ReadOnly = True
                     End If
                 End If
 
                 If Me.dgv_confirmar.Item(POS_DATAGRID.DIAS, index_row).Style.BackColor <> color_marcado Then
-                    If Not CType(Me.dgv_confirmar.Item(POS_DATAGRID.DIAS, index_row), DataGridViewTextBoxCell).ReadOnly Then
-                        CType(Me.dgv_confirmar.Item(POS_DATAGRID.DIAS, index_row), DataGridViewTextBoxCell).ReadOnly = True
+                    If Not Me.dgv_confirmar.Item(POS_DATAGRID.DIAS, index_row).ReadOnly Then
+                        Me.dgv_confirmar.Item(POS_DATAGRID.DIAS, index_row).ReadOnly = True
                     End If
                 End If
 
                 If Me.dgv_confirmar.Item(POS_DATAGRID.HOR, index_row).Style.BackColor <> color_marcado Then
-                    If Not CType(Me.dgv_confirmar.Item(POS_DATAGRID.HOR, index_row), DataGridViewTextBoxCell).ReadOnly Then
-                        CType(Me.dgv_confirmar.Item(POS_DATAGRID.HOR, index_row), DataGridViewTextBoxCell).ReadOnly = True
+                    If Not Me.dgv_confirmar.Item(POS_DATAGRID.HOR, index_row).ReadOnly Then
+                        Me.dgv_confirmar.Item(POS_DATAGRID.HOR, index_row).ReadOnly = True
                     End If
                 End If
 
                 If Me.dgv_confirmar.Item(POS_DATAGRID.SALON, index_row).Style.BackColor <> color_marcado Then
-                    If Not CType(Me.dgv_confirmar.Item(POS_DATAGRID.SALON, index_row), DataGridViewTextBoxCell).ReadOnly Then
-                        CType(Me.dgv_confirmar.Item(POS_DATAGRID.SALON, index_row), DataGridViewTextBoxCell).ReadOnly = True
+                    If Not Me.dgv_confirmar.Item(POS_DATAGRID.SALON, index_row).ReadOnly Then
+                        Me.dgv_confirmar.Item(POS_DATAGRID.SALON, index_row).ReadOnly = True
                     End If
                 End If
 
                 If Me.dgv_confirmar.Item(POS_DATAGRID.MAT, index_row).Style.BackColor <> color_marcado Then
-                    If Not CType(Me.dgv_confirmar.Item(POS_DATAGRID.MAT, index_row), DataGridViewTextBoxCell).ReadOnly Then
-                        CType(Me.dgv_confirmar.Item(POS_DATAGRID.MAT, index_row), DataGridViewTextBoxCell).ReadOnly = True
+                    If Not Me.dgv_confirmar.Item(POS_DATAGRID.MAT, index_row).ReadOnly Then
+                        Me.dgv_confirmar.Item(POS_DATAGRID.MAT, index_row).ReadOnly = True
                     End If
                 End If
             Next
@@ -1323,7 +1320,6 @@ Public Class FMateriaInscribirxHora
     Public Function Muestra_Dialogo_Inscribir(ByRef grupo_inscrito As ArrayList, formp As Form, ByRef list_matinscritas1 As ArrayList,
                                 ByRef puntero As Cursor, ByRef list_mat_solicita_alta1 As ArrayList) As Boolean
 
-        Dim la_primera_vez As Boolean = False
         Me.Cursor = puntero
         list_matinscritas = list_matinscritas1
         Me.ShowDialog(formp)
@@ -1526,7 +1522,7 @@ Public Class FMateriaInscribirxHora
         Dim objNoOportunidad As Calcular_No_Oportunidad.CCalcularNoOportunidad
         Dim op_kard As Short = 0
 
-        objNoOportunidad = New Calcular_No_Oportunidad.CCalcularNoOportunidad(clave_unica, clave_materia, cicloEscolar.Ciclo, cicloEscolar.Periodo, My.Settings.escolarConnectionString.ToString, 1, clave_carrera, Me.plan, 3)
+        objNoOportunidad = New Calcular_No_Oportunidad.CCalcularNoOportunidad(clave_unica, clave_materia, cicloEscolar.Ciclo, cicloEscolar.Periodo, My.Settings.escolarConnectionString, 1, clave_carrera, Me.plan, 3)
         objNoOportunidad.Calcula_Oportunidad_Nueva("", oportunidad_insertar, op_kard, msgerror, generacion)
 
         If oportunidad_insertar > 2 Then

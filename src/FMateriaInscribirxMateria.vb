@@ -137,13 +137,11 @@ Partial Public Class FMateriaInscribirxMateria
                 ' In English mode no database query runs, so dataset_con_datos stays Nothing. The
                 ' check below therefore also accepts excepcionINGLES.
                 If Not Me.excepcionINGLES Then
-                    dataset_con_datos = OBJ_COMPARTIDA.Consulta_Grupos_Inscripcion_BD(clave_desde_coleccion, Me.cicloEscolarInscripcion, bandera_error, clave_carrera, comun, nivel_preinscrita, mensaje_regreso, clave_unica, plan, generacion, "", New SqlConnection(My.Settings.escolarConnectionString.ToString))
+                    dataset_con_datos = OBJ_COMPARTIDA.Consulta_Grupos_Inscripcion_BD(clave_desde_coleccion, Me.cicloEscolarInscripcion, bandera_error, clave_carrera, comun, nivel_preinscrita, mensaje_regreso, clave_unica, plan, generacion, "", New SqlConnection(My.Settings.escolarConnectionString))
                 End If
                 Dim gruposDisponiblesv3 As New List(Of InformacionDUI.ClassDUI.GRUPOSINGLES)
-                Dim list_lista_de_espera As New ArrayList()
-                Dim xRecorrido, contador_cupos_a_insertar_ingles As Short
+                Dim xRecorrido As Short
                 xRecorrido = 0
-                contador_cupos_a_insertar_ingles = 0
                 Dim errorDui As String = ""
 
                 If dataset_con_datos IsNot Nothing OrElse Me.excepcionINGLES Then
@@ -271,32 +269,26 @@ registra_error:
                     Me.DGVConfirmar.DataSource = DT_gridview
                     MCompartido.Inserta_Columna_CheckBox_DataGridView("Marcado", Me.DGVConfirmar)
                     Oculta_Columnas_DataGridView(True, Me.excepcionINGLES)
-                    If True Then
-
-
-
-                        Dim band_busca_capacidades As Boolean = True
-                        Dim xContadorSCapacidades As Short = 0
-                        Dim xIndiceComun As Short = 0
-                        Me.ds_comunes = Nothing
-                        Me.es_comun = False
-                        For Each rowDT_gruposxmateria As DataRow In Me.DT_gruposxmateria.Rows
-                            If band_busca_capacidades Then
-                                ' Common-subject capacities are fetched once, from the first row's
-                                ' clave_materia, and this also sets es_comun.
-                                Volver_Generar_Capacidades(rowDT_gruposxmateria.Item("clave_materia"), bandera_error, False)
-                                band_busca_capacidades = False
-                            End If
-                            Me.Inserta_Renglones_DataTablexCodigo(rowDT_gruposxmateria, encontro, lista_materias_ingles, xContadorSCapacidades)
-                        Next
-                        ' xContadorSCapacidades counts only rows with nonzero capacity. Zero means
-                        ' the grid is empty, so the dialog closes.
-                        If xContadorSCapacidades = 0 Then
-                            MessageBox.Show("NO fueron encontrados grupos de la materia.", "AVISO", MessageBoxButtons.OK, MessageBoxIcon.Error)
-                            Me.Opacity = 0
-                            Me.Close()
-                            Exit Sub
+                    Dim band_busca_capacidades As Boolean = True
+                    Dim xContadorSCapacidades As Short = 0
+                    Me.ds_comunes = Nothing
+                    Me.es_comun = False
+                    For Each rowDT_gruposxmateria As DataRow In Me.DT_gruposxmateria.Rows
+                        If band_busca_capacidades Then
+                            ' Common-subject capacities are fetched once, from the first row's
+                            ' clave_materia, and this also sets es_comun.
+                            Volver_Generar_Capacidades(rowDT_gruposxmateria.Item("clave_materia"), bandera_error, False)
+                            band_busca_capacidades = False
                         End If
+                        Me.Inserta_Renglones_DataTablexCodigo(rowDT_gruposxmateria, encontro, lista_materias_ingles, xContadorSCapacidades)
+                    Next
+                    ' xContadorSCapacidades counts only rows with nonzero capacity. Zero means
+                    ' the grid is empty, so the dialog closes.
+                    If xContadorSCapacidades = 0 Then
+                        MessageBox.Show("NO fueron encontrados grupos de la materia.", "AVISO", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                        Me.Opacity = 0
+                        Me.Close()
+                        Exit Sub
                     End If
                 Else
                     ' This exits without closing, so the dialog stays open with the empty grid.
@@ -346,13 +338,12 @@ registra_error:
 
             If Not renglon_marcados Then Continue For
 
-            ' IIf evaluates both branches. The row counts as saturated if CVE_GPO_MOSTRAR, INS or
-            ' INS_COM carries the saturated colour; otherwise the colour of the MARCAR checkbox decides.
-            RENGLON_ES_SATURADO = IIf(Me.DGVConfirmar.Item(POS_DATAGRID.CVE_GPO_MOSTRAR, ronda_evitar_inscribir).Style.BackColor = Me.colorSaturado OrElse _
+            ' The row counts as saturated if CVE_GPO_MOSTRAR, INS, INS_COM or the MARCAR checkbox
+            ' carries the saturated colour.
+            RENGLON_ES_SATURADO = Me.DGVConfirmar.Item(POS_DATAGRID.CVE_GPO_MOSTRAR, ronda_evitar_inscribir).Style.BackColor = Me.colorSaturado OrElse _
                                  Me.DGVConfirmar.Item(POS_DATAGRID.INS, ronda_evitar_inscribir).Style.BackColor = Me.colorSaturado OrElse _
-                                 Me.DGVConfirmar.Item(POS_DATAGRID.INS_COM, ronda_evitar_inscribir).Style.BackColor = Me.colorSaturado, _
-                                 True, _
-                                 Me.DGVConfirmar.Item(POS_DATAGRID.MARCAR, ronda_evitar_inscribir).Style.BackColor = Me.colorSaturado)
+                                 Me.DGVConfirmar.Item(POS_DATAGRID.INS_COM, ronda_evitar_inscribir).Style.BackColor = Me.colorSaturado OrElse _
+                                 Me.DGVConfirmar.Item(POS_DATAGRID.MARCAR, ronda_evitar_inscribir).Style.BackColor = Me.colorSaturado
 
             If RENGLON_ES_SATURADO Then
                 renglon_saturado += 1
@@ -361,11 +352,10 @@ registra_error:
                 GoTo ACTUALIZAR_ERRORES
             End If
 
-            renglon_empalmados = IIf(Me.DGVConfirmar.Item(POS_DATAGRID.CVE_GPO_MOSTRAR, ronda_evitar_inscribir).Style.BackColor = Me.colorEmpalmado OrElse _
+            renglon_empalmados = Me.DGVConfirmar.Item(POS_DATAGRID.CVE_GPO_MOSTRAR, ronda_evitar_inscribir).Style.BackColor = Me.colorEmpalmado OrElse _
                                  Me.DGVConfirmar.Item(POS_DATAGRID.INS, ronda_evitar_inscribir).Style.BackColor = Me.colorEmpalmado OrElse _
-                                 Me.DGVConfirmar.Item(POS_DATAGRID.INS_COM, ronda_evitar_inscribir).Style.BackColor = Me.colorEmpalmado, _
-                                 True, _
-                                 Me.DGVConfirmar.Item(POS_DATAGRID.MARCAR, ronda_evitar_inscribir).Style.BackColor = Me.colorEmpalmado)
+                                 Me.DGVConfirmar.Item(POS_DATAGRID.INS_COM, ronda_evitar_inscribir).Style.BackColor = Me.colorEmpalmado OrElse _
+                                 Me.DGVConfirmar.Item(POS_DATAGRID.MARCAR, ronda_evitar_inscribir).Style.BackColor = Me.colorEmpalmado
 
             If renglon_empalmados Then
                 renglon_empalmado += 1
@@ -392,8 +382,7 @@ ACTUALIZAR_ERRORES:
 
             If evitar <> EVITA_INSCRIBIR.NADA Then
 
-                Dim mod_main As New ForAll
-                mod_main.Inserta_ListaEspera_BD(Me.clave_unica, _
+                OBJ_COMPARTIDA.Inserta_ListaEspera_BD(Me.clave_unica, _
                                                         Me.clave_materia, _
                                                         Me.cicloEscolarInscripcion, _
                                                         True, _
@@ -555,8 +544,8 @@ ACTUALIZAR_ERRORES:
                 For y = 1 To Me.DGVConfirmar.Rows.Count - 1
                     If Me.DGVConfirmar.Item(POS_DATAGRID.MARCAR, x).Style.BackColor <> Me.colorSaturado AndAlso _
                                 Me.DGVConfirmar.Item(POS_DATAGRID.MARCAR, x).Style.BackColor <> Me.colorEmpalmado Then
-                        If CType(Me.DGVConfirmar.Item(y, x), DataGridViewTextBoxCell).ReadOnly = False Then
-                            CType(Me.DGVConfirmar.Item(y, x), DataGridViewTextBoxCell).ReadOnly = True
+                        If Me.DGVConfirmar.Item(y, x).ReadOnly = False Then
+                            Me.DGVConfirmar.Item(y, x).ReadOnly = True
                         End If
                     End If
                 Next
@@ -564,11 +553,11 @@ ACTUALIZAR_ERRORES:
                 If Me.DGVConfirmar.Item(POS_DATAGRID.MARCAR, x).Style.BackColor <> Me.colorSaturado AndAlso _
                     Me.DGVConfirmar.Item(POS_DATAGRID.MARCAR, x).Style.BackColor <> Me.colorEmpalmado Then
                     'si no es taller lo mostramos solo de lectura
-                    If CType(Me.DGVConfirmar.Item(POS_DATAGRID.CAP, x), DataGridViewTextBoxCell).ReadOnly = False Then
-                        CType(Me.DGVConfirmar.Item(POS_DATAGRID.CAP, x), DataGridViewTextBoxCell).ReadOnly = True
+                    If Me.DGVConfirmar.Item(POS_DATAGRID.CAP, x).ReadOnly = False Then
+                        Me.DGVConfirmar.Item(POS_DATAGRID.CAP, x).ReadOnly = True
                     End If
-                    If CType(Me.DGVConfirmar.Item(POS_DATAGRID.INS, x), DataGridViewTextBoxCell).ReadOnly = False Then
-                        CType(Me.DGVConfirmar.Item(POS_DATAGRID.INS, x), DataGridViewTextBoxCell).ReadOnly = True
+                    If Me.DGVConfirmar.Item(POS_DATAGRID.INS, x).ReadOnly = False Then
+                        Me.DGVConfirmar.Item(POS_DATAGRID.INS, x).ReadOnly = True
                     End If
                 End If
             Next
@@ -641,10 +630,10 @@ ACTUALIZAR_ERRORES:
         DarFormatoColumna(Me.DGVConfirmar.Columns(POS_DATAGRID.SALON), True, 1, "Salones")
 
         'capacidad
-        DarFormatoColumna(Me.DGVConfirmar.Columns(POS_DATAGRID.CAP), IIf(excepcionINGLES, False, True), 1, "Cupo")
+        DarFormatoColumna(Me.DGVConfirmar.Columns(POS_DATAGRID.CAP), Not excepcionINGLES, 1, "Cupo")
 
         'inscritos
-        DarFormatoColumna(Me.DGVConfirmar.Columns(POS_DATAGRID.INS), IIf(excepcionINGLES, False, True), 1, "Inscritos")
+        DarFormatoColumna(Me.DGVConfirmar.Columns(POS_DATAGRID.INS), Not excepcionINGLES, 1, "Inscritos")
 
         'clave_carrera
         DarFormatoColumna(Me.DGVConfirmar.Columns(POS_DATAGRID.CVE_CAR), False, 0)
@@ -1025,9 +1014,8 @@ ACTUALIZAR_ERRORES:
 
     Private Sub Retorna_Sobrecupo(ByVal clave_materia As String, ByVal grupo As String, ByRef Sobrecupo As Short, ByRef Solicitudes As Short, ByVal sqlconexion As SqlConnection)
         Try
-            Dim objDS As New DataSet
             Dim mensaje_error As String = ""
-            objDS = OBJ_COMPARTIDA.Ordena_Sobrecupo_AutorizacionAlumnos_DB(clave_materia, grupo, Me.cicloEscolarInscripcion.Ciclo, Me.cicloEscolarInscripcion.Periodo, sqlconexion, mensaje_error)
+            Dim objDS As DataSet = OBJ_COMPARTIDA.Ordena_Sobrecupo_AutorizacionAlumnos_DB(clave_materia, grupo, Me.cicloEscolarInscripcion.Ciclo, Me.cicloEscolarInscripcion.Periodo, sqlconexion, mensaje_error)
 
             If mensaje_error <> "" Then
                 MessageBox.Show(mensaje_error, "ERROR", MessageBoxButtons.OK, MessageBoxIcon.Error)

@@ -497,7 +497,6 @@ Partial Public Class FMateriaInscribirxMaterias
             lab_materia_2.Text = nombre_materia_revalidada
         Else
             lab.Visible = False
-            lab_materia_1.Text = "Materia: " & gruposxMateria("materia")
             lab_materia_1.Text = gruposxMateria("materia")
             lab_materia_2.Visible = False
         End If
@@ -568,19 +567,19 @@ Partial Public Class FMateriaInscribirxMaterias
             dgv(POS_DATAGRID.MARCAR, i).Style.BackColor <> color_marcado AndAlso dgv(POS_DATAGRID.MARCAR, i).ReadOnly = False Then dgv(POS_DATAGRID.MARCAR, i).ReadOnly = False
                 For j As Short = 1 To dgv.Columns.Count - 1
                     If dgv(j, i).Style.BackColor = color_saturado AndAlso _
-                  dgv(j, i).Style.BackColor <> color_marcado AndAlso dgv(j, i).ReadOnly = False Then CType(dgv(j, i), DataGridViewTextBoxCell).ReadOnly = False
+                  dgv(j, i).Style.BackColor <> color_marcado AndAlso dgv(j, i).ReadOnly = False Then dgv(j, i).ReadOnly = False
                 Next
                 'PARA PONER EL SUBRAYADO PUNTEADO DE INSCRITOS Y CAPACIDAD
                 If dgv(POS_DATAGRID.CAP, i).Style.BackColor = color_saturado AndAlso _
             dgv(POS_DATAGRID.CAP, i).Style.BackColor <> color_marcado Then
-                    If CType(dgv(POS_DATAGRID.CAP, i), DataGridViewTextBoxCell).ReadOnly = False Then
-                        CType(dgv(POS_DATAGRID.CAP, i), DataGridViewTextBoxCell).ReadOnly = True
+                    If dgv(POS_DATAGRID.CAP, i).ReadOnly = False Then
+                        dgv(POS_DATAGRID.CAP, i).ReadOnly = True
                     End If
                 End If
                 If dgv(POS_DATAGRID.INS, i).Style.BackColor = color_saturado AndAlso _
            dgv(POS_DATAGRID.INS, i).Style.BackColor <> color_marcado Then
-                    If CType(dgv(POS_DATAGRID.INS, i), DataGridViewTextBoxCell).ReadOnly = False Then
-                        CType(dgv(POS_DATAGRID.INS, i), DataGridViewTextBoxCell).ReadOnly = True
+                    If dgv(POS_DATAGRID.INS, i).ReadOnly = False Then
+                        dgv(POS_DATAGRID.INS, i).ReadOnly = True
                     End If
                 End If
 
@@ -609,31 +608,31 @@ Partial Public Class FMateriaInscribirxMaterias
                 'PARA PONER EL SUBRAYADO PUNTEADO DE INSCRITOS Y CAPACIDAD
                 If ((dgv(POS_DATAGRID.CAP, i).Style.BackColor <> color_marcado AndAlso _
              dgv(POS_DATAGRID.CAP, i).ReadOnly = False)) Then _
-             CType(dgv(POS_DATAGRID.CAP, i), DataGridViewTextBoxCell).ReadOnly = True
+             dgv(POS_DATAGRID.CAP, i).ReadOnly = True
 
                 If ((dgv(POS_DATAGRID.INS, i).Style.BackColor <> color_marcado AndAlso dgv(POS_DATAGRID.INS, i).ReadOnly = False)) Then _
-         CType(dgv(POS_DATAGRID.INS, i), DataGridViewTextBoxCell).ReadOnly = True
+         dgv(POS_DATAGRID.INS, i).ReadOnly = True
 
                 '*********************************************
                 'PARA PONER EL SUBRAYADO PUNTEADO DE CLAVE MATERIA
                 If ((dgv(POS_DATAGRID.CVE_GPO_MOSTRAR, i).Style.BackColor <> color_marcado AndAlso dgv(POS_DATAGRID.CVE_GPO_MOSTRAR, i).ReadOnly = False)) Then _
-         CType(dgv(POS_DATAGRID.CVE_GPO_MOSTRAR, i), DataGridViewTextBoxCell).ReadOnly = True
+         dgv(POS_DATAGRID.CVE_GPO_MOSTRAR, i).ReadOnly = True
 
                 'PARA PONER EL SUBRAYADO PUNTEADO DE PROFESOR
                 If ((dgv(POS_DATAGRID.PROF, i).Style.BackColor <> color_marcado AndAlso dgv(POS_DATAGRID.PROF, i).ReadOnly = False)) Then _
-         CType(dgv(POS_DATAGRID.PROF, i), DataGridViewTextBoxCell).ReadOnly = True
+         dgv(POS_DATAGRID.PROF, i).ReadOnly = True
 
                 'PARA PONER EL SUBRAYADO PUNTEADO DE DIAS
                 If ((dgv(POS_DATAGRID.DIAS, i).Style.BackColor <> color_marcado AndAlso dgv(POS_DATAGRID.DIAS, i).ReadOnly = False)) Then _
-         CType(dgv(POS_DATAGRID.DIAS, i), DataGridViewTextBoxCell).ReadOnly = True
+         dgv(POS_DATAGRID.DIAS, i).ReadOnly = True
 
                 'PARA PONER EL SUBRAYADO PUNTEADO DE HORARIOS
                 If ((dgv(POS_DATAGRID.HOR, i).Style.BackColor <> color_marcado AndAlso dgv(POS_DATAGRID.HOR, i).ReadOnly = False)) Then _
-         CType(dgv(POS_DATAGRID.HOR, i), DataGridViewTextBoxCell).ReadOnly = True
+         dgv(POS_DATAGRID.HOR, i).ReadOnly = True
 
                 'PARA PONER EL SUBRAYADO PUNTEADO DE SALON
                 If ((dgv(POS_DATAGRID.SALON, i).Style.BackColor <> color_marcado AndAlso dgv(POS_DATAGRID.SALON, i).ReadOnly = False)) Then _
-         CType(dgv(POS_DATAGRID.SALON, i), DataGridViewTextBoxCell).ReadOnly = True
+         dgv(POS_DATAGRID.SALON, i).ReadOnly = True
 
 
             Next
@@ -830,7 +829,7 @@ Partial Public Class FMateriaInscribirxMaterias
 
                 Next
                 If hubo_profesor_que_impartio_en_ultimas2_oportunidades Then
-                    Dim resp_dos As DialogResult = Me.MessageBoxx("NO es posible Inscribir TALLER, con el profesor que lo llevó en las 2 oportunidades anteriores." + vbCrLf _
+                    Me.MessageBoxx("NO es posible Inscribir TALLER, con el profesor que lo llevó en las 2 oportunidades anteriores." + vbCrLf _
                            + vbCrLf + profesor, "AVISO", MessageBoxButtons.OK, MessageBoxIcon.Warning)
                     Return False
                 Else
@@ -843,7 +842,7 @@ Partial Public Class FMateriaInscribirxMaterias
         End If
         ' Reached only by "020" with the same professor, or by a career other than "020" and
         ' "003".
-        Dim resp As DialogResult = Me.MessageBoxx("NO es posible Inscribir TALLER, con el profesor que la llevó la oportunidad anterior." + vbCrLf _
+        Me.MessageBoxx("NO es posible Inscribir TALLER, con el profesor que la llevó la oportunidad anterior." + vbCrLf _
                 + vbCrLf + profesor, "AVISO", MessageBoxButtons.OK, MessageBoxIcon.Warning)
         Return False
 
@@ -1072,7 +1071,7 @@ Partial Public Class FMateriaInscribirxMaterias
         Dim obj_compartida As New Compartida.ForAll
         ' The dataset must carry at least six tables. Indexes 0 to 3 and 5 are read, and a missing
         ' index throws.
-        ds_complementaGrupos = obj_compartida.Consulta_Grupos_Inscripcion_BD(clave_materia, cicloEscolarInscribir, hubo_error, clave_carrera, comun, Me.nivel_preinscrita, "", clave_unica, plan, Me.generacion, "", New SqlConnection(My.Settings.escolarConnectionString.ToString()))
+        ds_complementaGrupos = obj_compartida.Consulta_Grupos_Inscripcion_BD(clave_materia, cicloEscolarInscribir, hubo_error, clave_carrera, comun, Me.nivel_preinscrita, "", clave_unica, plan, Me.generacion, "", New SqlConnection(My.Settings.escolarConnectionString))
 
 
 

@@ -13,7 +13,6 @@ Module MCompartido
     Friend Function Crea_Columnas_DataTablexCodigo() As DataTable
         '' DATATABLES
         Crea_Columnas_DataTablexCodigo = New DataTable("Datos")
-        Dim DC As DataColumn = Nothing
         Crea_Columnas_DataTablexCodigo.Columns.Add(AgregarColumna("clave_materia", "System.String", False, False))
         Crea_Columnas_DataTablexCodigo.Columns.Add(AgregarColumna("clave_grupo", "System.String", False, False))
         Crea_Columnas_DataTablexCodigo.Columns.Add(AgregarColumna("cve_gpo", "System.String", False, False))
@@ -247,7 +246,7 @@ Module MCompartido
         Dim modular2 As Boolean = CBool(materiaxInscribir.Cells(POS_DATAGRID.MODULAR).Value)
 
         ' verificamos si la Materia Que se Esta Inscribiendo es Modular
-        If If(modular1 = False, False, modular2) Then
+        If modular1 AndAlso modular2 Then
             ' 10-Feb-2009  15-Jun-2009
             ' 16-Jun-2009  24-Jun-2009
             If vigencia_inicial1 > vigencia_final2 OrElse vigencia_final1 < vigencia_inicial2 Then Return True
