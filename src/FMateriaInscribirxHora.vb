@@ -373,11 +373,7 @@ Public Class FMateriaInscribirxHora
                 End If
 
 
-                If es_comun Then
-                    cupo = CInt(CType(sender, DataGridView).Rows(e.RowIndex).Cells(POS_DATAGRID.CAP).Value)
-                Else
-                    cupo = CInt(CType(sender, DataGridView).Rows(e.RowIndex).Cells(POS_DATAGRID.CAP).Value)
-                End If
+                cupo = CInt(CType(sender, DataGridView).Rows(e.RowIndex).Cells(POS_DATAGRID.CAP).Value)
 
                 clave_carrera_materia_inscrita = CType(sender, DataGridView).Rows(e.RowIndex).Cells(POS_DATAGRID.CVE_CAR).Value
                 tipo_modalidad = Regresa_TipoModalidad_PreInscrita(clave_materia)
@@ -586,11 +582,7 @@ Public Class FMateriaInscribirxHora
                         dr("capacidad") = CType(obj_gruposxmateria("capacidad"), Integer)
                     End If
                 Else
-                    If es_comun Then
-                        dr("capacidad") = CType(obj_gruposxmateria("capacidad"), Integer)
-                    Else
-                        dr("capacidad") = CType(obj_gruposxmateria("capacidad"), Integer)
-                    End If
+                    dr("capacidad") = CType(obj_gruposxmateria("capacidad"), Integer)
                 End If
             End If
 
@@ -1175,20 +1167,11 @@ Public Class FMateriaInscribirxHora
         Dim inscritos As Short = 0
         Dim capacidad As Short = 0
 
-        If es_comun Then
-            If dgv_confirmar.Rows(i).Cells(POS_DATAGRID.INS).Value IsNot DBNull.Value Then
-                inscritos = dgv_confirmar.Rows(i).Cells(POS_DATAGRID.INS).Value
-            End If
-            If dgv_confirmar.Rows(i).Cells(POS_DATAGRID.CAP).Value IsNot DBNull.Value Then
-                capacidad = CType(dgv_confirmar.Rows(i).Cells(POS_DATAGRID.CAP).Value, Short)
-            End If
-        Else
-            If dgv_confirmar.Rows(i).Cells(POS_DATAGRID.INS).Value IsNot DBNull.Value Then
-                inscritos = dgv_confirmar.Rows(i).Cells(POS_DATAGRID.INS).Value
-            End If
-            If dgv_confirmar.Rows(i).Cells(POS_DATAGRID.CAP).Value IsNot DBNull.Value Then
-                capacidad = CType(dgv_confirmar.Rows(i).Cells(POS_DATAGRID.CAP).Value, Short)
-            End If
+        If dgv_confirmar.Rows(i).Cells(POS_DATAGRID.INS).Value IsNot DBNull.Value Then
+            inscritos = dgv_confirmar.Rows(i).Cells(POS_DATAGRID.INS).Value
+        End If
+        If dgv_confirmar.Rows(i).Cells(POS_DATAGRID.CAP).Value IsNot DBNull.Value Then
+            capacidad = CType(dgv_confirmar.Rows(i).Cells(POS_DATAGRID.CAP).Value, Short)
         End If
 
         ' Saturation rule. With capacidad 30, inscritos 30 the group is full, and with 29 it is

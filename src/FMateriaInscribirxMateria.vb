@@ -441,11 +441,7 @@ ACTUALIZAR_ERRORES:
                         vigencia_i = CType(sender, DataGridView).Rows(e.RowIndex).Cells(POS_DATAGRID.VIGENCIA_I).Value
                         vigencia_f = CType(sender, DataGridView).Rows(e.RowIndex).Cells(POS_DATAGRID.VIGENCIA_F).Value
                         modular = CStr(CType(sender, DataGridView).Rows(e.RowIndex).Cells(POS_DATAGRID.MODULAR).Value)
-                        If Me.es_comun Then
-                            cupo = CInt(CType(sender, DataGridView).Rows(e.RowIndex).Cells(POS_DATAGRID.CAP).Value)
-                        Else
-                            cupo = CInt(CType(sender, DataGridView).Rows(e.RowIndex).Cells(POS_DATAGRID.CAP).Value)
-                        End If
+                        cupo = CInt(CType(sender, DataGridView).Rows(e.RowIndex).Cells(POS_DATAGRID.CAP).Value)
                         clave_carrera_materia_inscrita = CType(sender, DataGridView).Rows(e.RowIndex).Cells(POS_DATAGRID.CVE_CAR).Value
                         rpe_profesor = CType(sender, DataGridView).Rows(e.RowIndex).Cells(POS_DATAGRID.RPE).Value
                         clave_paquete = CType(sender, DataGridView).Rows(e.RowIndex).Cells(POS_DATAGRID.CVE_PAQUETE).Value

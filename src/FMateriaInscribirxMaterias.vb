@@ -364,11 +364,7 @@ Partial Public Class FMateriaInscribirxMaterias
             Next
         ElseIf Not hubo_error Then
             For i As Integer = 0 To dgv.Rows.Count - 1
-                If es_comun Then
-                    dgv.Rows(i).Cells(POS_DATAGRID.INS).Value = 0
-                Else
-                    dgv.Rows(i).Cells(POS_DATAGRID.INS).Value = 0
-                End If
+                dgv.Rows(i).Cells(POS_DATAGRID.INS).Value = 0
                 cve_gpomat = dgv.Rows(i).Cells(POS_DATAGRID.HOR).Value
                 cve_gpomat = cve_gpomat.Replace(".", ":")
                 dgv.Rows(i).Cells(POS_DATAGRID.HOR).Value = cve_gpomat
@@ -670,13 +666,8 @@ Partial Public Class FMateriaInscribirxMaterias
         dgv.Rows(i).Cells(POS_DATAGRID.HOR).Value = cve_gpomat
         Dim INS As Short = 0
         Dim CAP As Short = 0
-        If es_comun Then
-            If Not dgv.Rows(i).Cells(POS_DATAGRID.INS).Value Is System.DBNull.Value Then INS = dgv.Rows(i).Cells(POS_DATAGRID.INS).Value
-            If Not dgv.Rows(i).Cells(POS_DATAGRID.CAP).Value Is System.DBNull.Value Then CAP = dgv.Rows(i).Cells(POS_DATAGRID.CAP).Value
-        Else
-            If Not dgv.Rows(i).Cells(POS_DATAGRID.INS).Value Is System.DBNull.Value Then INS = dgv.Rows(i).Cells(POS_DATAGRID.INS).Value
-            If Not dgv.Rows(i).Cells(POS_DATAGRID.CAP).Value Is System.DBNull.Value Then CAP = dgv.Rows(i).Cells(POS_DATAGRID.CAP).Value
-        End If
+        If Not dgv.Rows(i).Cells(POS_DATAGRID.INS).Value Is System.DBNull.Value Then INS = dgv.Rows(i).Cells(POS_DATAGRID.INS).Value
+        If Not dgv.Rows(i).Cells(POS_DATAGRID.CAP).Value Is System.DBNull.Value Then CAP = dgv.Rows(i).Cells(POS_DATAGRID.CAP).Value
 
         If INS >= CAP OrElse CAP = 0 Then
             dgv.Rows(i).Cells(POS_DATAGRID.INS).Style.BackColor = color_saturado
@@ -942,11 +933,7 @@ Partial Public Class FMateriaInscribirxMaterias
                 Me.hora_final_inscribir1 = dgrow.Cells(POS_DATAGRID.HFIN).Value
                 Me.dias_inscribir1 = dgrow.Cells(POS_DATAGRID.DIAS).Value
                 Me.clave_grupo1 = dgrow.Cells(POS_DATAGRID.CVE_GPO).Value
-                If es_comun Then
-                    Me.cupo1 = CInt(dgrow.Cells(POS_DATAGRID.CAP).Value)
-                Else
-                    Me.cupo1 = CInt(dgrow.Cells(POS_DATAGRID.CAP).Value)
-                End If
+                Me.cupo1 = CInt(dgrow.Cells(POS_DATAGRID.CAP).Value)
                 Me.clave_carrera_materia_inscrita1 = dgrow.Cells(POS_DATAGRID.CVE_CAR).Value
                 Me.rpe_profesor1 = dgrow.Cells(POS_DATAGRID.RPE).Value
                 ' clave_paquete is shared by both grids, so the last grid clicked sets it.
@@ -1020,11 +1007,7 @@ Partial Public Class FMateriaInscribirxMaterias
                 vigencia_f2 = dgrow.Cells(POS_DATAGRID.VIGENCIA_F).Value
                 modular2 = CBool(CStr(dgrow.Cells(POS_DATAGRID.MODULAR).Value))
 
-                If es_comun Then
-                    Me.cupo2 = CInt(dgrow.Cells(POS_DATAGRID.CAP).Value)
-                Else
-                    Me.cupo2 = CInt(dgrow.Cells(POS_DATAGRID.CAP).Value)
-                End If
+                Me.cupo2 = CInt(dgrow.Cells(POS_DATAGRID.CAP).Value)
                 Me.clave_carrera_materia_inscrita2 = dgrow.Cells(POS_DATAGRID.CVE_CAR).Value
                 Me.rpe_profesor2 = dgrow.Cells(POS_DATAGRID.RPE).Value
                 clave_paquete = dgrow.Cells(POS_DATAGRID.CVE_PAQUETE).Value
