@@ -53,7 +53,7 @@ Public Class FMateriaInscribirxHora
 
     Private clave_carrera_materia_inscrita As String
     Private pos_horaxdia As Point
-    Private ancho_extra As Integer
+    Private alto_extra As Integer
     Private rpe_profesor As String
     Private obj_cupos As CUPOS
     Private obj_tipo_proceso As ForAll.TIPOS_PROCESOS
@@ -422,7 +422,7 @@ Public Class FMateriaInscribirxHora
     ''' </summary>
     Private Sub dgv_confirmar_Scroll(ByVal sender As Object, ByVal e As System.Windows.Forms.ScrollEventArgs) Handles dgv_confirmar.Scroll
         If bandera_recorte Then
-            dgv_confirmar.Size = New System.Drawing.Size(dgv_confirmar.Size.Width, dgv_confirmar.Size.Height + ancho_extra)
+            dgv_confirmar.Size = New System.Drawing.Size(dgv_confirmar.Size.Width, dgv_confirmar.Size.Height + alto_extra)
         End If
     End Sub
 
@@ -637,7 +637,7 @@ Public Class FMateriaInscribirxHora
     ''' </summary>
     Private Function Actualiza_Grupos_Saturados(ByRef dgv_confirmar As DataGridView, ByVal plan As Short, ByVal carrera As String, ByVal generacion As Short) As Boolean
 
-        Dim cve_gpo As String = ""
+        Dim horario As String = ""
         Dim existe_cupos As Boolean
         Dim hubo_error1 As Boolean
 
@@ -690,9 +690,9 @@ Public Class FMateriaInscribirxHora
                     ' colored as full even when its capacity is 0.
                     If Not hubo_error1 Then
                         Me.dgv_confirmar.Rows(i).Cells(POS_DATAGRID.INS).Value = 0
-                        cve_gpo = Me.dgv_confirmar.Rows(i).Cells(POS_DATAGRID.HOR).Value
-                        cve_gpo = cve_gpo.Replace(".", ":")
-                        Me.dgv_confirmar.Rows(i).Cells(POS_DATAGRID.HOR).Value = cve_gpo
+                        horario = Me.dgv_confirmar.Rows(i).Cells(POS_DATAGRID.HOR).Value
+                        horario = horario.Replace(".", ":")
+                        Me.dgv_confirmar.Rows(i).Cells(POS_DATAGRID.HOR).Value = horario
                     Else
                         Return False
                     End If
@@ -1254,23 +1254,23 @@ Public Class FMateriaInscribirxHora
 
     ''' <summary>
     ''' With 16 rows or more, the designer size is kept. Otherwise the grid height becomes the sum
-    ''' of the row heights plus RowHeadersWidth, and ancho_extra ends as the last row's height. For
+    ''' of the row heights plus RowHeadersWidth, and alto_extra ends as the last row's height. For
     ''' example, 5 rows of 22 px with RowHeadersWidth 41 give 151. The form then becomes 151 + 195 =
     ''' 346 high, and Panel1 sits at 52 + 151 + 8 = 211.
     ''' </summary>
     Private Sub RecortaFormulario(ByRef dgv_confirmar As DataGridView)
-        Dim err As Integer
+        Dim alto As Integer
         Dim total_rows As Integer
         total_rows = dgv_confirmar.Rows.Count
         If total_rows >= 16 Then
             Exit Sub
         Else
-            err = 0
+            alto = 0
             Dim obj_row As DataGridViewRow
 
             For Each obj_row In dgv_confirmar.Rows
-                err += obj_row.Height
-                ancho_extra = obj_row.Height
+                alto += obj_row.Height
+                alto_extra = obj_row.Height
                 ' Enables Inscribir when any row still has an editable checkbox. Load has already
                 ' enabled the button before this point.
                 If Not obj_row.Cells(POS_DATAGRID.MARCAR).ReadOnly Then
@@ -1278,10 +1278,10 @@ Public Class FMateriaInscribirxHora
                 End If
             Next
 
-            err += dgv_confirmar.RowHeadersWidth
-            dgv_confirmar.Size = New System.Drawing.Size(dgv_confirmar.Size.Width, err)
+            alto += dgv_confirmar.RowHeadersWidth
+            dgv_confirmar.Size = New System.Drawing.Size(dgv_confirmar.Size.Width, alto)
 
-            ' The Scroll handler adds ancho_extra only while this flag is up. Only a Scroll raised
+            ' The Scroll handler adds alto_extra only while this flag is up. Only a Scroll raised
             ' by this nudge grows the grid by one row, and later user scrolling does not.
             bandera_recorte = True
             dgv_confirmar.HorizontalScrollingOffset = dgv_confirmar.HorizontalScrollingOffset + 1

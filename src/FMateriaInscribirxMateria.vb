@@ -8,7 +8,7 @@ Partial Public Class FMateriaInscribirxMateria
     Private cicloescolarActual, cicloEscolarInscripcion As Calcular_Ciclo_Periodo.CicloEscolar
     Dim clave_unica, hora_inicio_inscribir, hora_final_inscribir As String, dias_inscribir, clave_materia As String
     Dim clave_carrera, clave_grupo As String, nombre_materia_revalidada As String
-    Dim clave_carrera_materia_inscrita As String, comun As Short, cupo As Long, ancho_extra As Integer
+    Dim clave_carrera_materia_inscrita As String, comun As Short, cupo As Long, alto_extra As Integer
     Dim sqlconexion As SqlConnection, rpe_profesor As String
     Dim nivel_preinscrita As Short
     Dim obj_cupos As CUPOS
@@ -326,17 +326,17 @@ registra_error:
 
     Private Sub Validar_Lista_Espera(ByVal plan As Short, ByVal carrera As String, ByVal generacion As Short)
         Dim evitar As EVITA_INSCRIBIR = EVITA_INSCRIBIR.NADA, ronda_evitar_inscribir As Short
-        Dim renglon_marcados, RENGLON_ES_SATURADO As Boolean, renglon_empalmados As Boolean
-        Dim renglon_saturado, renglon_empalmado, xDefault As Short
-        renglon_saturado = 0 : renglon_empalmado = 0 : xDefault = 0
+        Dim renglon_solo_lectura, RENGLON_ES_SATURADO As Boolean, renglon_empalmados As Boolean
+        Dim renglon_saturado, renglon_empalmado, total_solo_lectura As Short
+        renglon_saturado = 0 : renglon_empalmado = 0 : total_solo_lectura = 0
 
         ' Only rows whose ReadOnly flag is set are counted. ActualizarPropiedadesRenglon sets that
         ' flag on the rows it colours as full or clashing; free rows keep an editable checkbox
-        ' and are skipped, which keeps xDefault below the row count.
+        ' and are skipped, which keeps total_solo_lectura below the row count.
         For ronda_evitar_inscribir = 0 To Me.DGVConfirmar.Rows.Count - 1
-            renglon_marcados = Me.DGVConfirmar.Rows.Item(ronda_evitar_inscribir).ReadOnly
+            renglon_solo_lectura = Me.DGVConfirmar.Rows.Item(ronda_evitar_inscribir).ReadOnly
 
-            If Not renglon_marcados Then Continue For
+            If Not renglon_solo_lectura Then Continue For
 
             ' The row counts as saturated if CVE_GPO_MOSTRAR, INS, INS_COM or the MARCAR checkbox
             ' carries the saturated colour.
@@ -362,12 +362,12 @@ registra_error:
             End If
 
 ACTUALIZAR_ERRORES:
-            xDefault += 1
+            total_solo_lectura += 1
         Next
 
         ' This also holds for an empty grid (0 = 0). Inscribir is then hidden, and since both
         ' counters stay 0, evitar stays NADA and nothing goes to the wait list.
-        If xDefault = Me.DGVConfirmar.Rows.Count Then
+        If total_solo_lectura = Me.DGVConfirmar.Rows.Count Then
 
             Me.b_inscribir.Visible = False
             ' Both kinds present gives AMBAS, only one kind gives SATURADA or EMPALMADA, and none
@@ -518,7 +518,7 @@ ACTUALIZAR_ERRORES:
     ''' </summary>
     Private Sub dgv_confirmar_Scroll(ByVal sender As Object, ByVal e As System.Windows.Forms.ScrollEventArgs) Handles DGVConfirmar.Scroll
         If Me.bandera_recorte = True Then
-            Me.DGVConfirmar.Size = New Size(Me.DGVConfirmar.Size.Width, Me.DGVConfirmar.Size.Height + Me.ancho_extra)
+            Me.DGVConfirmar.Size = New Size(Me.DGVConfirmar.Size.Width, Me.DGVConfirmar.Size.Height + Me.alto_extra)
         End If
     End Sub
 
@@ -737,11 +737,11 @@ ACTUALIZAR_ERRORES:
     ''' also mark the group saturated.
     ''' </summary>
     Private Sub ActualizaRenglonSaturado(ByRef opcionInscripcion As DataGridViewRow)
-        Dim solicitudes As Short = If(opcionInscripcion.Cells(POS_DATAGRID.INS).Value IsNot DBNull.Value, opcionInscripcion.Cells(POS_DATAGRID.INS).Value, 0)
+        Dim inscritos As Short = If(opcionInscripcion.Cells(POS_DATAGRID.INS).Value IsNot DBNull.Value, opcionInscripcion.Cells(POS_DATAGRID.INS).Value, 0)
         Dim cupo As Short = If(opcionInscripcion.Cells(POS_DATAGRID.CAP).Value IsNot DBNull.Value, opcionInscripcion.Cells(POS_DATAGRID.CAP).Value, 0)
         ' The horario text is shown with ':' instead of '.'.
         opcionInscripcion.Cells(POS_DATAGRID.HOR).Value = CStr(opcionInscripcion.Cells(POS_DATAGRID.HOR).Value).Replace(".", ":")
-        If cupo > solicitudes Then
+        If cupo > inscritos Then
             ActualizarPropiedadesRenglon(opcionInscripcion, Me.colorDesmarcado, True)
         Else
             ActualizarPropiedadesRenglon(opcionInscripcion, Me.colorSaturado, True)
@@ -1084,20 +1084,20 @@ ACTUALIZAR_ERRORES:
     Private Sub RecortaFormulario(ByRef dgv_confirmar As DataGridView)
         ' The grid is shrunk only when it has fewer than 16 rows. Example: 5 rows of 22 px plus a
         ' RowHeadersWidth of 41 gives 151, and the form becomes 151 + 260 px tall.
-        Dim alto_material_seleccion As Integer = dgv_confirmar.Rows.Count()
-        If Not alto_material_seleccion < 16 Then
+        Dim total_rows As Integer = dgv_confirmar.Rows.Count()
+        If Not total_rows < 16 Then
 
         Else
             Dim x As Integer = 0
             For Each row_grid_mayor As DataGridViewRow In dgv_confirmar.Rows
                 x += row_grid_mayor.Height
-                ' ancho_extra ends up as the last row's height.
-                Me.ancho_extra = row_grid_mayor.Height
+                ' alto_extra ends up as the last row's height.
+                Me.alto_extra = row_grid_mayor.Height
             Next
             x += dgv_confirmar.RowHeadersWidth()
             dgv_confirmar.Size = New Size(dgv_confirmar.Size.Width, x)
             ' The flag is set only around the offset nudge. If that nudge raises Scroll, the
-            ' handler grows the grid by ancho_extra once.
+            ' handler grows the grid by alto_extra once.
             Me.bandera_recorte = True
             dgv_confirmar.HorizontalScrollingOffset += 1
             Me.bandera_recorte = False

@@ -46,7 +46,7 @@ Partial Public Class FMateriaInscribirxMaterias
     Private clave_carrera As String
     Private nombre_materia_revalidada As String
     Private comun As Short
-    Private ancho_extra As Integer
+    Private alto_extra As Integer
     Private sqlconexion As SqlConnection
     Private nivel_preinscrita As Short
     Private obj_edo_inscripcion_insertado As Compartida.ForAll.EDO_INSCRIPCION
@@ -94,7 +94,7 @@ Partial Public Class FMateriaInscribirxMaterias
 #End Region
 
 
-    Private Sub FMateriaInscribirxMateria_Leave(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Leave
+    Private Sub FMateriaInscribirxMaterias_Leave(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Leave
     End Sub
 
     Private Sub FMateriaInscribir_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
@@ -141,32 +141,32 @@ Partial Public Class FMateriaInscribirxMaterias
     ''' </summary>
     Private Sub Validar_Lista_Espera(ByVal plan As Short, ByVal carrera As String, ByVal generacion As Short, ByRef dgv As DataGridView)
         Dim lista_espera As Compartida.ForAll.EVITA_INSCRIBIR = Compartida.ForAll.EVITA_INSCRIBIR.PUEDE_INCSCRIBIR
+        Dim total_solo_lectura As Short = 0
         Dim total_saturadas As Short = 0
-        Dim total_saturadas_empalmadas As Short = 0
         Dim total_empalmadas As Short = 0
         For i As Short = 0 To dgv.Rows.Count - 1
             If dgv.Rows(i).ReadOnly Then
                 If dgv(POS_DATAGRID.CVE_GPO_MOSTRAR, i).Style.BackColor = color_saturado OrElse dgv(POS_DATAGRID.INS, i).Style.BackColor = color_saturado OrElse dgv(POS_DATAGRID.INS_COM, i).Style.BackColor = color_saturado OrElse _
                 dgv(POS_DATAGRID.MARCAR, i).Style.BackColor = color_saturado Then
-                    total_saturadas_empalmadas += 1
+                    total_saturadas += 1
                 ElseIf dgv(POS_DATAGRID.CVE_GPO_MOSTRAR, i).Style.BackColor = color_empalmado OrElse dgv(POS_DATAGRID.INS, i).Style.BackColor = color_empalmado OrElse dgv(POS_DATAGRID.INS_COM, i).Style.BackColor = color_empalmado OrElse _
                     dgv(POS_DATAGRID.MARCAR, i).Style.BackColor = color_empalmado Then
                     total_empalmadas += 1
                 End If
-                total_saturadas += 1
+                total_solo_lectura += 1
             End If
         Next
         ' An empty grid also passes this test (0 = 0) and hides the button. If every row is
         ' read-only but none is grey or red, lista_espera keeps its initial PUEDE_INCSCRIBIR.
-        If total_saturadas = dgv.Rows.Count Then
+        If total_solo_lectura = dgv.Rows.Count Then
             ' Visibility is set from this grid alone. When ParaCargar runs for both grids, the
             ' later call for dgv_confirmar2 decides it.
             b_inscribir.Visible = False
-            If total_saturadas_empalmadas > 0 AndAlso total_empalmadas > 0 Then
+            If total_saturadas > 0 AndAlso total_empalmadas > 0 Then
                 lista_espera = Compartida.ForAll.EVITA_INSCRIBIR.SATURADAS_EMPALMADAS
-            ElseIf total_saturadas_empalmadas > 0 AndAlso total_empalmadas = 0 Then
+            ElseIf total_saturadas > 0 AndAlso total_empalmadas = 0 Then
                 lista_espera = Compartida.ForAll.EVITA_INSCRIBIR.SATURADAS
-            ElseIf total_empalmadas > 0 AndAlso total_saturadas_empalmadas = 0 Then
+            ElseIf total_empalmadas > 0 AndAlso total_saturadas = 0 Then
                 lista_espera = Compartida.ForAll.EVITA_INSCRIBIR.EMPALMADAS
             End If
             If Not lista_espera = Compartida.ForAll.EVITA_INSCRIBIR.PUEDE_INCSCRIBIR Then
@@ -198,18 +198,18 @@ Partial Public Class FMateriaInscribirxMaterias
     End Sub
     ''' <summary>
     ''' Acts only inside RecortaFormulario's flag window, where each Scroll grows the grid by
-    ''' ancho_extra, one row's height.
+    ''' alto_extra, one row's height.
     ''' </summary>
     Private Sub dgv_confirmar_Scroll(ByVal sender As Object, ByVal e As System.Windows.Forms.ScrollEventArgs) Handles dgv_confirmar.Scroll
         If bandera_recorte Then
-            dgv_confirmar.Size = New System.Drawing.Size(dgv_confirmar.Size.Width, dgv_confirmar.Size.Height + ancho_extra)
+            dgv_confirmar.Size = New System.Drawing.Size(dgv_confirmar.Size.Width, dgv_confirmar.Size.Height + alto_extra)
 
         End If
 
     End Sub
     Private Sub dgv_confirmar2_Scroll(ByVal sender As Object, ByVal e As System.Windows.Forms.ScrollEventArgs) Handles dgv_confirmar2.Scroll
         If bandera_recorte Then
-            dgv_confirmar2.Size = New System.Drawing.Size(dgv_confirmar2.Size.Width, dgv_confirmar2.Size.Height + ancho_extra)
+            dgv_confirmar2.Size = New System.Drawing.Size(dgv_confirmar2.Size.Width, dgv_confirmar2.Size.Height + alto_extra)
 
         End If
 
@@ -329,7 +329,7 @@ Partial Public Class FMateriaInscribirxMaterias
     ''' row. Returns False only when the query reports an error; an empty result is not an error.
     ''' </summary>
     Private Function Actualiza_Grupos_Saturados(ByVal clave_materia As String, ByVal es_comun As Boolean, ByVal ds_comunes As DataSet, ByVal plan As Short, ByVal carrera As String, ByVal generacion As Short, ByRef dgv As DataGridView) As Boolean
-        Dim cve_gpomat As String = ""
+        Dim horario As String = ""
         Dim clave_grupo_saturado As Boolean = False
         Dim hubo_error As Boolean = False
         MCompartido.Consulta_Inscritos_Materia_Grupo_BD(clave_materia, cicloEscolarInscribir, hubo_error, sqlconexion, DT_inscritos, plan, carrera, generacion)
@@ -365,9 +365,9 @@ Partial Public Class FMateriaInscribirxMaterias
         ElseIf Not hubo_error Then
             For i As Integer = 0 To dgv.Rows.Count - 1
                 dgv.Rows(i).Cells(POS_DATAGRID.INS).Value = 0
-                cve_gpomat = dgv.Rows(i).Cells(POS_DATAGRID.HOR).Value
-                cve_gpomat = cve_gpomat.Replace(".", ":")
-                dgv.Rows(i).Cells(POS_DATAGRID.HOR).Value = cve_gpomat
+                horario = dgv.Rows(i).Cells(POS_DATAGRID.HOR).Value
+                horario = horario.Replace(".", ":")
+                dgv.Rows(i).Cells(POS_DATAGRID.HOR).Value = horario
                 If dgv.Rows(i).Cells(POS_DATAGRID.CAP).Value = "0" Then
                     Actualiza_Color_Saturado_y_Formato_Horario(i, dgv, es_comun)
                 End If
@@ -645,7 +645,7 @@ Partial Public Class FMateriaInscribirxMaterias
     ''' Escape (Chr(27)) closes the form with Cancel. The form's KeyPreview lets the key arrive even
     ''' while a grid has focus.
     ''' </summary>
-    Private Sub FMateriaInscribirxMateria_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles Me.KeyPress
+    Private Sub FMateriaInscribirxMaterias_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles Me.KeyPress
         If e.KeyChar = Chr(Keys.Escape) Then
             Me.DialogResult = Windows.Forms.DialogResult.Cancel
             Me.Close()
@@ -660,10 +660,10 @@ Partial Public Class FMateriaInscribirxMaterias
     ''' text.
     ''' </summary>
     Private Sub Actualiza_Color_Saturado_y_Formato_Horario(ByVal i As Integer, ByRef dgv As DataGridView, ByVal es_comun As Boolean)
-        Dim cve_gpomat As String = ""
-        cve_gpomat = dgv.Rows(i).Cells(POS_DATAGRID.HOR).Value
-        cve_gpomat = cve_gpomat.Replace(".", ":")
-        dgv.Rows(i).Cells(POS_DATAGRID.HOR).Value = cve_gpomat
+        Dim horario As String = ""
+        horario = dgv.Rows(i).Cells(POS_DATAGRID.HOR).Value
+        horario = horario.Replace(".", ":")
+        dgv.Rows(i).Cells(POS_DATAGRID.HOR).Value = horario
         Dim INS As Short = 0
         Dim CAP As Short = 0
         If Not dgv.Rows(i).Cells(POS_DATAGRID.INS).Value Is System.DBNull.Value Then INS = dgv.Rows(i).Cells(POS_DATAGRID.INS).Value
@@ -698,14 +698,14 @@ Partial Public Class FMateriaInscribirxMaterias
     ''' of 389, and Panel1 at grid top + 137.
     ''' </summary>
     Private Sub RecortaFormulario(ByRef dgv As DataGridView)
-        Dim ancho_grid As Integer = dgv.Rows.Count
-        If ancho_grid < 16 Then
+        Dim total_rows As Integer = dgv.Rows.Count
+        If total_rows < 16 Then
             Dim tamaño_de_renglones As Integer = 0
             For Each row As DataGridViewRow In dgv.Rows
                 tamaño_de_renglones += row.Height
                 ' Ends as the last row's height. With no rows it keeps its earlier value, and the
                 ' grid shrinks to RowHeadersWidth alone.
-                ancho_extra = row.Height
+                alto_extra = row.Height
             Next
             tamaño_de_renglones += dgv.RowHeadersWidth
             dgv.Size = New System.Drawing.Size(dgv.Size.Width, tamaño_de_renglones)
@@ -748,7 +748,7 @@ Partial Public Class FMateriaInscribirxMaterias
     ''' <summary>
     ''' Restores the arrow cursor after Muestra_Dialogo_Inscribir set puntero.
     ''' </summary>
-    Private Sub FMateriaInscribirxMateria_Shown(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Shown
+    Private Sub FMateriaInscribirxMaterias_Shown(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Shown
         Me.Cursor = Cursors.Arrow
 
     End Sub
@@ -865,7 +865,7 @@ Partial Public Class FMateriaInscribirxMaterias
 
 #End Region
 
-    Private Sub FMateriaInscribirxMateria_LocationChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.LocationChanged
+    Private Sub FMateriaInscribirxMaterias_LocationChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.LocationChanged
     End Sub
 
 
@@ -1048,7 +1048,7 @@ Partial Public Class FMateriaInscribirxMaterias
     ''' or the count query fails. hubo_error is shared with the caller.
     ''' </summary>
     Public Function ParaCargar(ByVal clave_materia As String, ByRef DT_gruposxmateria As DataTable, ByRef DT_talleres As DataTable, ByRef obj_cupos As Short, ByRef DT_gridview As DataTable, ByRef dgv As DataGridView, ByRef hubo_error As Boolean, ByRef DT_inscripciones As DataTable, ByRef lab As Label, ByRef lab_materia_1 As Label, ByRef lab_materia_2 As Label)
-        Dim DT_Ciclo_PeriodoActual As DataTable = Nothing
+        Dim DT_cupoxMateria As DataTable = Nothing
         Dim ds_complementaGrupos As DataSet = Nothing
 
         Dim obj_compartida As New Compartida.ForAll
@@ -1088,9 +1088,9 @@ Partial Public Class FMateriaInscribirxMaterias
                 obj_cupos = CUPOS.CUPO_TOTAL_ACTIVO
             End If
             If Not ds_complementaGrupos.Tables(5) Is Nothing AndAlso ds_complementaGrupos.Tables(5).Rows.Count > 0 Then
-                DT_Ciclo_PeriodoActual = ds_complementaGrupos.Tables(5)
+                DT_cupoxMateria = ds_complementaGrupos.Tables(5)
             Else
-                DT_Ciclo_PeriodoActual = Nothing
+                DT_cupoxMateria = Nothing
             End If
         End If
         If hubo_error Then
@@ -1131,7 +1131,7 @@ Partial Public Class FMateriaInscribirxMaterias
                         inicializar = False
                     End If
                     Inserta_Renglones_DataTablexCodigo(renglon, DT_gridview, es_comun, _
-                               lab, lab_materia_1, lab_materia_2, CType(obj_cupos, CUPOS), DT_talleres, lista_materias_ingles, obj_compartida.RegresaCupoxMateria(DT_Ciclo_PeriodoActual, renglon, encontro), encontro, obj_compartida)
+                               lab, lab_materia_1, lab_materia_2, CType(obj_cupos, CUPOS), DT_talleres, lista_materias_ingles, obj_compartida.RegresaCupoxMateria(DT_cupoxMateria, renglon, encontro), encontro, obj_compartida)
 
                 Next
                 ' Saturation runs before clashes. That way the clash pass skips grey rows, and a
