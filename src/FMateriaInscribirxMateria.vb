@@ -1085,9 +1085,7 @@ ACTUALIZAR_ERRORES:
         ' The grid is shrunk only when it has fewer than 16 rows. Example: 5 rows of 22 px plus a
         ' RowHeadersWidth of 41 gives 151, and the form becomes 151 + 260 px tall.
         Dim total_rows As Integer = dgv_confirmar.Rows.Count()
-        If Not total_rows < 16 Then
-
-        Else
+        If total_rows < 16 Then
             Dim x As Integer = 0
             For Each row_grid_mayor As DataGridViewRow In dgv_confirmar.Rows
                 x += row_grid_mayor.Height
