@@ -664,7 +664,7 @@ Public Class FMateriaInscribirxHora
                     Me.dgv_confirmar.Rows(i).Cells(POS_DATAGRID.INS_COM).Value = 0
                 End If
 
-                Actualiza_Color_Saturado_y_Formato_Horario(i, Me.dgv_confirmar, Me.es_comun)
+                Actualiza_Color_Saturado_y_Formato_Horario(i, Me.dgv_confirmar)
             Else
                 MCompartido.Consulta_Inscritos_Materia_Grupo_BD(Me.dgv_confirmar.Rows(i).Cells(POS_DATAGRID.CVE_MAT).Value, _
                                             Me.cicloEscolar, hubo_error1, Me.sqlconexion, Me.DT_inscritos, plan, carrera, generacion)
@@ -676,13 +676,13 @@ Public Class FMateriaInscribirxHora
                            Me.dgv_confirmar.Rows(i).Cells(POS_DATAGRID.CVE_GPO).Value = Me.DT_inscritos.Rows(j).Item("clave_grupo") Then
                             Me.dgv_confirmar.Rows(i).Cells(POS_DATAGRID.INS).Value = Me.DT_inscritos.Rows(j).Item("inscritos")
 
-                            Actualiza_Color_Saturado_y_Formato_Horario(i, Me.dgv_confirmar, Me.es_comun)
+                            Actualiza_Color_Saturado_y_Formato_Horario(i, Me.dgv_confirmar)
                             existe_cupos = True
                             Exit For
                         End If
                     Next
                     If Not existe_cupos Then
-                        Actualiza_Color_Saturado_y_Formato_Horario(i, Me.dgv_confirmar, Me.es_comun)
+                        Actualiza_Color_Saturado_y_Formato_Horario(i, Me.dgv_confirmar)
                     End If
                 Else
                     ' With no enrolled-count table and no error, the group counts as empty.
@@ -1156,7 +1156,7 @@ Public Class FMateriaInscribirxHora
     ''' Every "." in HOR is turned into ":", so "7.00" is shown as "7:00". Running it a second
     ''' time changes nothing.
     ''' </summary>
-    Private Sub Actualiza_Color_Saturado_y_Formato_Horario(ByVal i As Integer, ByRef dgv_confirmar As DataGridView, ByVal es_comun As Boolean)
+    Private Sub Actualiza_Color_Saturado_y_Formato_Horario(ByVal i As Integer, ByRef dgv_confirmar As DataGridView)
         Dim horario As String = ""
 
         horario = dgv_confirmar.Rows(i).Cells(POS_DATAGRID.HOR).Value

@@ -350,7 +350,7 @@ Partial Public Class FMateriaInscribirxMaterias
                         Else
                             dgv.Rows(i).Cells(POS_DATAGRID.INS).Value = DT_inscritos.Rows(j)("inscritos")
                         End If
-                        Actualiza_Color_Saturado_y_Formato_Horario(i, dgv, es_comun)
+                        Actualiza_Color_Saturado_y_Formato_Horario(i, dgv)
                         clave_grupo_saturado = True
                         Exit For
                     End If
@@ -359,7 +359,7 @@ Partial Public Class FMateriaInscribirxMaterias
                 ' Unmatched rows keep the 0 set by Inserta_Renglones_DataTablexCodigo but still
                 ' get the horario format and capacity check, so zero-capacity groups turn grey.
                 If Not clave_grupo_saturado Then
-                    Actualiza_Color_Saturado_y_Formato_Horario(i, dgv, es_comun)
+                    Actualiza_Color_Saturado_y_Formato_Horario(i, dgv)
                 End If
             Next
         ElseIf Not hubo_error Then
@@ -369,7 +369,7 @@ Partial Public Class FMateriaInscribirxMaterias
                 horario = horario.Replace(".", ":")
                 dgv.Rows(i).Cells(POS_DATAGRID.HOR).Value = horario
                 If dgv.Rows(i).Cells(POS_DATAGRID.CAP).Value = "0" Then
-                    Actualiza_Color_Saturado_y_Formato_Horario(i, dgv, es_comun)
+                    Actualiza_Color_Saturado_y_Formato_Horario(i, dgv)
                 End If
 
             Next
@@ -659,7 +659,7 @@ Partial Public Class FMateriaInscribirxMaterias
     ''' "." into ":" in horario, e.g. "7.00-9.00" into "7:00-9:00", so HOR must hold non-null
     ''' text.
     ''' </summary>
-    Private Sub Actualiza_Color_Saturado_y_Formato_Horario(ByVal i As Integer, ByRef dgv As DataGridView, ByVal es_comun As Boolean)
+    Private Sub Actualiza_Color_Saturado_y_Formato_Horario(ByVal i As Integer, ByRef dgv As DataGridView)
         Dim horario As String = ""
         horario = dgv.Rows(i).Cells(POS_DATAGRID.HOR).Value
         horario = horario.Replace(".", ":")
